@@ -641,7 +641,7 @@ Public Class CParentsOffspring
     ''' error rates e1 and e2 and K alleles at the locus. The order within each pair does not
     ''' matter. All alleles must be non-negative.
     ''' </summary>
-    Public Function PObsGenotypeFromLatent_Wang(ByVal A1 As Integer, ByVal A2 As Integer, ByVal B1 As Integer, ByVal B2 As Integer, ByVal K As Integer, ByVal e1 As Double, ByVal e2 As Double) As Double
+    Public Shared Function PObsGenotypeFromLatent_Wang(ByVal A1 As Integer, ByVal A2 As Integer, ByVal B1 As Integer, ByVal B2 As Integer, ByVal K As Integer, ByVal e1 As Double, ByVal e2 As Double) As Double
 
         '(modified from PObsGenotypeFromLatent () to allow multiallelic loci).
         'function calculates the probability of observing genotype (B1,B2), given that
@@ -3242,6 +3242,7 @@ triplet_exit:
             ' written here.
             .ID = GENEPOP.ID
             .mNLoci = GENEPOP.NLoci
+            .mLocusIDs = GENEPOP.LocusIDs
             .mAlleleIDs = GENEPOP.AlleleIDs
             .mNAlleles = GENEPOP.NAlleles
             .mMaxNAlleles = GENEPOP.MaxNAlleles
@@ -3915,8 +3916,8 @@ next_locus:
     ''' Writes three samples in the order females, males, offspring, which is the order
     ''' OpenGENEPOPFile reads. Each allele ID is left-padded with zeros to three characters (7
     ''' becomes 007, 12 becomes 012), and each genotype is written as six characters. A longer
-    ''' allele ID raises error 9999. Every allele must be scored, because -1 would be used
-    ''' directly as an allele index.
+    ''' allele ID raises error 9999. An unscored allele is written as GENEPOP's missing code,
+    ''' 000.
     ''' </summary>
     Public Sub WriteDataAsGENEPOPFile(ByVal strPath As String)
 
@@ -3952,8 +3953,8 @@ next_locus:
                 a = GenotypesFemales(i, j, 0)
                 b = GenotypesFemales(i, j, 1)
 
-                allele1 = AlleleIDs(j, a)
-                allele2 = AlleleIDs(j, b)
+                If a = -1 Then allele1 = "0" Else allele1 = AlleleIDs(j, a)
+                If b = -1 Then allele2 = "0" Else allele2 = AlleleIDs(j, b)
 
                 Select Case allele1.Length - 1
                     Case 0
@@ -3997,8 +3998,8 @@ next_locus:
                 a = GenotypesMales(i, j, 0)
                 b = GenotypesMales(i, j, 1)
 
-                allele1 = AlleleIDs(j, a)
-                allele2 = AlleleIDs(j, b)
+                If a = -1 Then allele1 = "0" Else allele1 = AlleleIDs(j, a)
+                If b = -1 Then allele2 = "0" Else allele2 = AlleleIDs(j, b)
 
                 Select Case allele1.Length - 1
                     Case 0
@@ -4038,8 +4039,8 @@ next_locus:
                 a = GenotypesOffspring(i, j, 0)
                 b = GenotypesOffspring(i, j, 1)
 
-                allele1 = AlleleIDs(j, a)
-                allele2 = AlleleIDs(j, b)
+                If a = -1 Then allele1 = "0" Else allele1 = AlleleIDs(j, a)
+                If b = -1 Then allele2 = "0" Else allele2 = AlleleIDs(j, b)
 
                 Select Case allele1.Length - 1
                     Case 0

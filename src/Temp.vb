@@ -168,7 +168,7 @@ Module Temp
                 Else
                     pop_freq = 2.0# * dam_allele_1_freq * dam_allele_2_freq
                 End If
-                prob_latent_dam = PopulationGenetics.PObsGenotypeFromLatent_Wang(dam_allele_1, dam_allele_2, DamObs1, DamObs2, k, e1, e2)
+                prob_latent_dam = CParentsOffspring.PObsGenotypeFromLatent_Wang(dam_allele_1, dam_allele_2, DamObs1, DamObs2, k, e1, e2)
 
                 ' pop_prob plays the role for the sire that pop_freq plays for the dam.
                 For i3 = 0 To n_sire_alleles
@@ -182,10 +182,10 @@ Module Temp
                         Else
                             pop_prob = 2.0# * sire_allele_1_freq * sire_allele_2_freq
                         End If
-                        prob_latent_sire = PopulationGenetics.PObsGenotypeFromLatent_Wang(sire_allele_1, sire_allele_2, SireObs1, SireObs2, k, e1, e2)
+                        prob_latent_sire = CParentsOffspring.PObsGenotypeFromLatent_Wang(sire_allele_1, sire_allele_2, SireObs1, SireObs2, k, e1, e2)
                         ' Each parent passes either latent allele with probability 1/2, so each of
                         ' the four dam/sire allele pairings gets weight 0.25.
-                        prob_latent_off = 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(dam_allele_1, sire_allele_1, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(dam_allele_1, sire_allele_2, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(dam_allele_2, sire_allele_1, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(dam_allele_2, sire_allele_2, OffObs1, OffObs2, k, e1, e2)
+                        prob_latent_off = 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(dam_allele_1, sire_allele_1, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(dam_allele_1, sire_allele_2, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(dam_allele_2, sire_allele_1, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(dam_allele_2, sire_allele_2, OffObs1, OffObs2, k, e1, e2)
                         ' Each term multiplies the dam's latent genotype frequency, the chance the
                         ' dam is observed as DamObs1/DamObs2 given that latent genotype, the same
                         ' two factors for the sire, and the chance of the offspring's observation
@@ -242,14 +242,14 @@ Module Temp
             For i2 = i1 To k - 1
                 dam_freq_2 = f(locus, i2)
                 If i1 = i2 Then pop_freq = dam_freq_1 ^ 2 Else pop_freq = 2.0# * dam_freq_1 * dam_freq_2
-                prob_latent_dam = PopulationGenetics.PObsGenotypeFromLatent_Wang(i1, i2, DamObs1, DamObs2, k, e1, e2)
+                prob_latent_dam = CParentsOffspring.PObsGenotypeFromLatent_Wang(i1, i2, DamObs1, DamObs2, k, e1, e2)
                 For i3 = 0 To k - 1
                     latent_freq_1 = f(locus, i3)
                     For i4 = i3 To k - 1
                         latent_freq_2 = f(locus, i4)
                         If i3 = i4 Then pop_prob = latent_freq_1 ^ 2 Else pop_prob = 2.0# * latent_freq_1 * latent_freq_2
-                        prob_latent_sire = PopulationGenetics.PObsGenotypeFromLatent_Wang(i3, i4, SireObs1, SireObs2, k, e1, e2)
-                        prob_off = 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(i1, i3, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(i1, i4, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(i2, i3, OffObs1, OffObs2, k, e1, e2) + 0.25# * PopulationGenetics.PObsGenotypeFromLatent_Wang(i2, i4, OffObs1, OffObs2, k, e1, e2)
+                        prob_latent_sire = CParentsOffspring.PObsGenotypeFromLatent_Wang(i3, i4, SireObs1, SireObs2, k, e1, e2)
+                        prob_off = 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i1, i3, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i1, i4, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i2, i3, OffObs1, OffObs2, k, e1, e2) + 0.25# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i2, i4, OffObs1, OffObs2, k, e1, e2)
                         TransmissionProbability_WangErrors_Slow += pop_freq * prob_latent_dam * (pop_prob * prob_latent_sire) * prob_off
                     Next i4
                 Next i3
@@ -372,13 +372,13 @@ Module Temp
                 Else
                     pop_freq = 2.0# * ParentAlleleFreq1 * ParentAlleleFreq2
                 End If
-                prob_latent_parent = PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele1, ParentAllele2, ParentObs1, ParentObs2, k, e1, e2)
+                prob_latent_parent = CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele1, ParentAllele2, ParentObs1, ParentObs2, k, e1, e2)
                 For i3 = 0 To n_off_alleles
                     OffAllele = OffAlleles(i3)
                     OffAlleleProb = OffAlleleProbs(i3)
                     ' The known parent passes either latent allele with probability 1/2, paired
                     ' with OffAllele from the unknown parent.
-                    prob_unknown_parent = 0.5# * PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele1, OffAllele, OffObs1, OffObs2, k, e1, e2) + 0.5# * PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele2, OffAllele, OffObs1, OffObs2, k, e1, e2)
+                    prob_unknown_parent = 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele1, OffAllele, OffObs1, OffObs2, k, e1, e2) + 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele2, OffAllele, OffObs1, OffObs2, k, e1, e2)
                     TransmissionProbability_OneParentUnknown_WangErrors += pop_freq * prob_latent_parent * OffAlleleProb * prob_unknown_parent
                 Next i3
             Next i2
@@ -496,11 +496,11 @@ Module Temp
                 Else
                     pop_freq = 2.0# * ParentAlleleFreq1 * ParentAlleleFreq2
                 End If
-                prob_latent_parent = PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele1, ParentAllele2, ParentObs1, ParentObs2, k, e1, e2)
+                prob_latent_parent = CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele1, ParentAllele2, ParentObs1, ParentObs2, k, e1, e2)
                 For i3 = 0 To n_off_alleles
                     OffAllele = OffAlleles(i3)
                     OffAlleleProb = OffAlleleProbs(i3)
-                    prob_unknown_parent = 0.5# * PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele1, OffAllele, OffObs1, OffObs2, k, e1, e2) + 0.5# * PopulationGenetics.PObsGenotypeFromLatent_Wang(ParentAllele2, OffAllele, OffObs1, OffObs2, k, e1, e2)
+                    prob_unknown_parent = 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele1, OffAllele, OffObs1, OffObs2, k, e1, e2) + 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(ParentAllele2, OffAllele, OffObs1, OffObs2, k, e1, e2)
                     TransmissionProbability_OneParentUnknown_WangErrors_Medium += pop_freq * prob_latent_parent * OffAlleleProb * prob_unknown_parent
                 Next i3
             Next i2
@@ -568,10 +568,10 @@ Module Temp
                 Else
                     pooled_prob_latent_parents = 2.0# * latent_freq_1 * latent_freq_2
                 End If
-                prob_latent_parent = kalinowski_library.PopulationGenetics.PObsGenotypeFromLatent_Wang(i2, i3, ParentObs1, ParentObs2, k, e1, e2)
+                prob_latent_parent = CParentsOffspring.PObsGenotypeFromLatent_Wang(i2, i3, ParentObs1, ParentObs2, k, e1, e2)
                 For i4 = 0 To k - 1
                     freq3 = f(locus, i4)
-                    prob_off_given_parents = 0.5# * kalinowski_library.PopulationGenetics.PObsGenotypeFromLatent_Wang(i2, i4, OffObs1, OffObs2, k, e1, e2) + 0.5# * kalinowski_library.PopulationGenetics.PObsGenotypeFromLatent_Wang(i3, i4, OffObs1, OffObs2, k, e1, e2)
+                    prob_off_given_parents = 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i2, i4, OffObs1, OffObs2, k, e1, e2) + 0.5# * CParentsOffspring.PObsGenotypeFromLatent_Wang(i3, i4, OffObs1, OffObs2, k, e1, e2)
                     WangGenotypePool(i2, i3, i4) = prob_off_given_parents
                     ' freq3 is the chance that the unknown parent transmits allele i4.
                     TransmissionProbability_OneParentUnknown_WangErrors_Slow += pooled_prob_latent_parents * prob_latent_parent * freq3 * prob_off_given_parents
@@ -628,7 +628,7 @@ Module Temp
                 Else
                     pop_freq = 2.0# * AlleleFreq1 * AlleleFreq2
                 End If
-                HWProbability_WangErrors += pop_freq * kalinowski_library.PopulationGenetics.PObsGenotypeFromLatent_Wang(Allele1, Allele2, A1Obs, A2Obs, k, e1, e2)
+                HWProbability_WangErrors += pop_freq * CParentsOffspring.PObsGenotypeFromLatent_Wang(Allele1, Allele2, A1Obs, A2Obs, k, e1, e2)
             Next i2
         Next i1
 
@@ -656,7 +656,7 @@ Module Temp
                 Else
                     pop_freq = 2.0# * freq1 * freq2
                 End If
-                HWProbability_WangErrors_Slow += pop_freq * kalinowski_library.PopulationGenetics.PObsGenotypeFromLatent_Wang(i1, i2, A1Obs, A2Obs, k, e1, e2)
+                HWProbability_WangErrors_Slow += pop_freq * CParentsOffspring.PObsGenotypeFromLatent_Wang(i1, i2, A1Obs, A2Obs, k, e1, e2)
             Next i2
         Next i1
 
