@@ -4,16 +4,6 @@
 ''' </summary>
 Public Class DataFileTests
 
-    Friend Shared Function DataFile(ByVal name As String) As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)
-    End Function
-
-    Friend Shared Function OpenTestData() As CParentsOffspring
-        Dim mData As New CParentsOffspring()
-        Assert.True(mData.OpenGENEPOPFile(DataFile("parents.txt")))
-        Return mData
-    End Function
-
     <Fact>
     Public Sub OpenGENEPOPFile_ReadsFemalesMalesAndOffspring()
         Dim mData As CParentsOffspring = OpenTestData()
