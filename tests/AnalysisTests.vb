@@ -2,7 +2,7 @@
 ''' Simulation and analysis jobs of the main window, through the CParentsOffspring calls its
 ''' handlers make. In parents.txt offspring O1 to O3 are F1xM1, F2xM2 and F3xM3, O4 is F4xM4 with
 ''' a misscored allele at Omy3, O5 has mother F1 and an unsampled father, and O6 (F1xM2) has an
-''' unscored allele at Omy3.
+''' unscored allele at Omy3; F3 has one at Omy2.
 ''' </summary>
 Public Class AnalysisTests
 
