@@ -1,7 +1,5 @@
 ' Stands in for the outside library kalinowski_library, which cannot be had here: only the members that Mykiss calls.
 
-Imports System.IO
-
 Public Module FileProcedures
 
     ''' <summary>
@@ -12,10 +10,13 @@ Public Module FileProcedures
     End Function
 
     ''' <summary>
-    ''' The file chosen in a save dialog, or "" on cancel.
+    ''' The file chosen in a save dialog, or "" on cancel. The dialog asks before an existing file
+    ''' is replaced, so that file is removed: Files_WriteToFile then starts it anew.
     ''' </summary>
     Public Function Files_GetFileNameToSaveAs(ByVal strFilter As String, ByVal strTitle As String) As String
-        Return FileNameFromDialog(New SaveFileDialog, strFilter, strTitle)
+        Dim strFile As String = FileNameFromDialog(New SaveFileDialog, strFilter, strTitle)
+        If strFile <> "" Then File.Delete(strFile)
+        Return strFile
     End Function
 
     Private Function FileNameFromDialog(ByVal dlg As FileDialog, ByVal strFilter As String, ByVal strTitle As String) As String
