@@ -297,6 +297,8 @@ Public Class frmMykissMain
 
         Next
 
+        ' Under Mono, replacing the text of a focused box whose whole text is selected and scrolled throws.
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = sM.ToString
         Me.tabsMykiss.SelectedTab = Me.tabOutput
 
@@ -453,6 +455,7 @@ Public Class frmMykissMain
         Dim sTxt As String = "Allele frequencies OBSERVED" & vbCrLf & vbCrLf
         sTxt &= mData.AlleleFrequenciesToString()
 
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = sTxt
         Me.tabsMykiss.SelectedTab = Me.tabOutput
         Me.Update()
@@ -545,6 +548,7 @@ Public Class frmMykissMain
             .Append(mData.GenotypesToString)
         End With
 
+        Me.rtbInput.DeselectAll()
         Me.rtbInput.Text = s.ToString
         Me.tabsMykiss.SelectedTab = Me.tabInput
         Me.Update()
@@ -610,6 +614,7 @@ Public Class frmMykissMain
             .Append("*Genotyping error")
         End With
 
+        Me.rtbInput.DeselectAll()
         Me.rtbInput.Text = s.ToString
         Me.tabsMykiss.SelectedTab = Me.tabInput
         Me.Update()
@@ -649,7 +654,9 @@ Public Class frmMykissMain
         ' Drops the data and clears both text boxes. The Busy check stops this from running during
         ' an analysis.
         mData = Nothing
+        Me.rtbInput.DeselectAll()
         Me.rtbInput.Text = ""
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = ""
         Me.tabsMykiss.SelectedTab = Me.tabInput
 
@@ -785,6 +792,7 @@ Public Class frmMykissMain
         End If
 
         Me.tabsMykiss.SelectedTab = Me.tabOutput
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = "Running..."
         Me.Refresh()
 
@@ -986,6 +994,7 @@ Public Class frmMykissMain
             sG.AppendLine()
         Next
 
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = s.ToString
         Me.tabsMykiss.SelectedTab = Me.tabOutput
         Me.Update()
@@ -1329,6 +1338,7 @@ Public Class frmMykissMain
             sG.AppendLine()
         Next
 
+        Me.rtbOutput.DeselectAll()
         Me.rtbOutput.Text = s.ToString
         Me.tabsMykiss.SelectedTab = Me.tabOutput
         Me.Update()
@@ -1424,6 +1434,7 @@ Public Class frmMykissMain
 
         ' Results go to the Input tab. Write output to text file reads rtbOutput, so it will not
         ' save them.
+        Me.rtbInput.DeselectAll()
         Me.rtbInput.Text = s.ToString
         Me.tabsMykiss.SelectedTab = Me.tabInput
         Me.Update()

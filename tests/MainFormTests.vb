@@ -25,4 +25,23 @@ Public Class MainFormTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Close_AfterTheFocusedTextIsSelectedAndScrolledToTheEnd()
+        Using frm As New frmMykissMain
+            frm.Show()
+            frm.mData = OpenTestData()
+            Dim sLines As String = String.Join(vbCrLf, Enumerable.Repeat(frm.mData.GenotypesToString(), 20))
+            frm.rtbInput.Text = sLines
+            frm.rtbOutput.Text = sLines
+            frm.tabsMykiss.SelectedTab = frm.tabInput
+            frm.ActiveControl = frm.rtbInput
+            frm.rtbInput.SelectAll()
+            frm.rtbInput.ScrollToCaret()
+
+            frm.CloseDataToolStripMenuItem.PerformClick()
+            Assert.Equal("", frm.rtbInput.Text)
+            Assert.Equal("", frm.rtbOutput.Text)
+        End Using
+    End Sub
+
 End Class

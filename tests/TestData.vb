@@ -1,3 +1,7 @@
+' The analysis code calls Application.DoEvents, which under Mono takes the X events that a form
+' test on another thread waits for: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The data files that the tests ship, in data/.
 ''' </summary>
