@@ -165,7 +165,7 @@ Public Class CParentsOffspring
     End Property
 
     ''' <summary>
-    ''' Default offspring IDs are F1 to Fn. There is no unknown entry, so the array has exactly
+    ''' Default offspring IDs are O1 to On. There is no unknown entry, so the array has exactly
     ''' NOffspring items.
     ''' </summary>
     Public ReadOnly Property OffspringIDs() As String()
@@ -175,7 +175,7 @@ Public Class CParentsOffspring
                 ReDim mOffspringIDs(0 To NOffspring - 1)
                 Dim i As Integer
                 For i = 0 To NOffspring - 1
-                    mOffspringIDs(i) = "F" & (i + 1)
+                    mOffspringIDs(i) = "O" & (i + 1)
                 Next i
 
             End If
@@ -302,7 +302,8 @@ Public Class CParentsOffspring
     ''' <summary>
     ''' Negative log-likelihood of the offspring for given relative stock fitnesses. w holds
     ''' NStocks - 1 values: w(0) is stock 1's fitness, and stock 0 is fixed at 1. Returns 1e99
-    ''' for any non-positive fitness and +Infinity when an offspring has zero likelihood.
+    ''' for any non-positive fitness and +Infinity when an offspring has zero likelihood. Each
+    ''' adult's stock is read from MaleStockIDs and FemaleStockIDs.
     ''' </summary>
     Function LogLikelihoodRelativeFitness_MatingPairs(ByVal w() As Double) As Double
 
@@ -386,6 +387,9 @@ Public Class CParentsOffspring
             'loop   '   for each potential mating pair
             For Fj = 0 To NAdultMalesSampled - 1
                 For Mj = 0 To NAdultFemalesSampled - 1
+                    ' k and j are the stocks of this sire and dam.
+                    k = MaleStockIDs(Fj)
+                    j = FemaleStockIDs(Mj)
                     Dim pmk As Double
                     pmk = p(k) / NMalesPerStock(k)
 
@@ -449,6 +453,7 @@ Public Class CParentsOffspring
         Parameters = EstimateFitnessModelParameters_DownhillSimplex()
         MissingFemales = Parameters(0)
         beta = Parameters(1)
+        Return True
 
     End Function
     ''' <summary>
@@ -499,7 +504,7 @@ Public Class CParentsOffspring
 
         If K0 > 1 Then
             a(0) = 0
-            For i = 0 To K0 - 1
+            For i = 1 To K0 - 1
                 a(i) = Parameters(offset + i - 1)
             Next
         End If
@@ -512,8 +517,8 @@ Public Class CParentsOffspring
 
         If K2 > 0 Then
             For k = 0 To K2 - 1
-                beta(k) = Parameters(K0 - 1 + K1 + 2 * k)
-                gamma(k) = Parameters(K0 - 1 + K1 + 2 * k + 1)
+                beta(k) = Parameters(offset + K0 - 1 + K1 + 2 * k)
+                gamma(k) = Parameters(offset + K0 - 1 + K1 + 2 * k + 1)
             Next
         End If
 
@@ -546,7 +551,7 @@ Public Class CParentsOffspring
             If K2 > 0 Then
                 For k = 0 To K2 - 1
                     theta = theta + beta(k) * PhenotypesQuadraticFemales(i, k)
-                    theta = theta + beta(k) * PhenotypesQuadraticFemales(i, k) ^ 2
+                    theta = theta + gamma(k) * PhenotypesQuadraticFemales(i, k) ^ 2
                 Next
             End If
 
@@ -749,8 +754,8 @@ Public Class CParentsOffspring
         ' for each offspring
         ' for each male
         ' for each female
-        ' sets up IncludeFemales(,) so that the array tells us which
-        'pairs of parents may be the parents of the offspring individual, considering only coding loci
+        ' sets up IncludedMothers(,,) so that the array tells us which
+        'pairs of parents can not be the parents of the offspring individual (True), considering only coding loci
         Dim offs As Integer
         Dim Mg1 As Integer
         Dim Mg2 As Integer
@@ -763,17 +768,17 @@ Public Class CParentsOffspring
         Dim k As Integer
         Dim j As Integer
 
-        For k = 0 To NMalesPerStock(0) - 1
-            For j = 0 To NFemalesPerStock(0) - 1
+        For k = 0 To NAdultMalesSampled - 1
+            For j = 0 To NAdultFemalesSampled - 1
                 For offs = 0 To NOffspring - 1
 
                     IncludedMothers(k, j, offs) = False
 
                     For i = 0 To NLoci - 1
-                        Fg1 = GenotypesFemales(k, i, 0)
-                        Fg2 = GenotypesFemales(k, i, 1)
-                        Mg1 = GenotypesMales(j, i, 0)
-                        Mg2 = GenotypesMales(j, i, 1)
+                        Fg1 = GenotypesFemales(j, i, 0)
+                        Fg2 = GenotypesFemales(j, i, 1)
+                        Mg1 = GenotypesMales(k, i, 0)
+                        Mg2 = GenotypesMales(k, i, 1)
                         Offa = GenotypesOffspring(offs, i, 0)
                         Offb = GenotypesOffspring(offs, i, 1)
 
@@ -806,14 +811,14 @@ Public Class CParentsOffspring
             For j = 0 To NAdultFemalesSampled - 1
                 female = False
                 For k = 0 To NAdultMalesSampled - 1
-                    If IncludedMothers(j, k, offs) = False Then
+                    If IncludedMothers(k, j, offs) = False Then
                         female = True
-                        StockI = 0
+                        StockI = FemaleStockIDs(j)
                         Exit For
                     End If
                 Next
-                If female Then Exit For
                 If female Then TempNMales = TempNMales + 1
+                If female Then Exit For
             Next
             If TempNMales = 1 Then
                 ExclusiveOffsp(StockI) = ExclusiveOffsp(StockI) + 1
@@ -824,14 +829,14 @@ Public Class CParentsOffspring
                 For k = 0 To NMalesPerStock(StocK) - 1
                     AlternateMalePoolExists = False
                     For j = 0 To NAdultFemalesSampled - 1
-                        If IncludedMothers(j, k, offs) = False Then
+                        If IncludedMothers(MaleIndex(StocK, k), j, offs) = False Then
                             AlternateMalePoolExists = True
                             TempStockOfMale = StocK
                             Exit For
                         End If
                     Next
-                    If AlternateMalePoolExists Then Exit For
                     If AlternateMalePoolExists Then TempNMales = TempNMales + 1
+                    If AlternateMalePoolExists Then Exit For
                 Next
             Next
             If TempNMales = 1 Then
@@ -856,9 +861,9 @@ Public Class CParentsOffspring
     End Function
     ''' <summary>
     ''' Uses the true dam and sire stocks recorded by a simulation. Each offspring counts once
-    ''' for its dam's stock and once for its sire's stock, and the counts are then divided by
-    ''' stock 0's count. Example: 40 for stock 0 and 20 for stock 1 give 1 and 0.5. Stock 0
-    ''' needs at least one count.
+    ''' for its dam's stock and once for its sire's stock, an unknown parent (stock -1) for
+    ''' none, and the counts are then divided by stock 0's count. Example: 40 for stock 0 and
+    ''' 20 for stock 1 give 1 and 0.5. Stock 0 needs at least one count.
     ''' </summary>
     Public Function EstimateRelativeFitness_PerfectParentageAssignment() As Double()
         'minor modification... fitness of stock with most females = 1
@@ -874,8 +879,8 @@ Public Class CParentsOffspring
         For offs = 0 To NOffspring - 1
             DamStock = OffspringDamStocks(offs)
             SireStock = OffspringSireStocks(offs)
-            w(DamStock) = w(DamStock) + 1
-            w(SireStock) = w(SireStock) + 1
+            If DamStock >= 0 Then w(DamStock) = w(DamStock) + 1
+            If SireStock >= 0 Then w(SireStock) = w(SireStock) + 1
         Next
 
         'convert to relative
@@ -1221,13 +1226,14 @@ Public Class CParentsOffspring
                     For i = 0 To nitems - 1
                         If (i <> hi) Then
                             For j = 0 To nvars - 1
-                                p(i, j) = psum(j) * 0.5 * (p(i, j) + p(hi, j))
+                                psum(j) = 0.5 * (p(i, j) + p(hi, j))
+                                p(i, j) = psum(j)
                             Next
                             y_j(i) = LogLikelihoodRelativeFitness_MatingPairs(psum)
                         End If
                     Next
                     iterations = iterations + nvars
-                    NumericalRecipes.GET_PSUM(p, nvars, nitems)
+                    psum = NumericalRecipes.GET_PSUM(p, nvars, nitems)
                 End If
             Else
                 ' Reflection -> Improvement
@@ -1483,13 +1489,14 @@ Public Class CParentsOffspring
                     For i = 0 To nitems - 1
                         If (i <> hi) Then
                             For j = 0 To nvars - 1
-                                p(i, j) = psum(j) * 0.5 * (p(i, j) + p(hi, j))
+                                psum(j) = 0.5 * (p(i, j) + p(hi, j))
+                                p(i, j) = psum(j)
                             Next
                             y_j(i) = LogLikelihoodFitnessModel_Females(psum)
                         End If
                     Next
                     iterations = iterations + nvars
-                    NumericalRecipes.GET_PSUM(p, nvars, nitems)
+                    psum = NumericalRecipes.GET_PSUM(p, nvars, nitems)
                 End If
             Else
                 ' Reflection -> Improvement
@@ -1762,13 +1769,14 @@ Public Class CParentsOffspring
                     For i = 0 To nitems - 1
                         If (i <> hi) Then
                             For j = 0 To nvars - 1
-                                p(i, j) = psum(j) * 0.5 * (p(i, j) + p(hi, j))
+                                psum(j) = 0.5 * (p(i, j) + p(hi, j))
+                                p(i, j) = psum(j)
                             Next
                             y_j(i) = LogLikelihoodErrorRates_Wang(psum)
                         End If
                     Next
                     iterations = iterations + nvars
-                    NumericalRecipes.GET_PSUM(p, nvars, nitems)
+                    psum = NumericalRecipes.GET_PSUM(p, nvars, nitems)
                 End If
             Else
                 ' Reflection -> Improvement
@@ -1791,8 +1799,8 @@ Public Class CParentsOffspring
     ''' proportional to WStocks, then an individual within the stock from per-stock Dirichlet
     ''' weights whose concentration comes from NeToN. With probability m, a parent is unknown
     ''' instead. Every stock gets mmNFemalesPerStock females and the same number of males. Fills
-    ''' OffspringDams and OffspringSires with global indices (N for unknown), the offspring IDs
-    ''' and the RS shares.
+    ''' the adults' stock IDs, OffspringDams and OffspringSires with global indices (N for
+    ''' unknown), their stocks (-1 for unknown), the offspring IDs and the RS shares.
     ''' </summary>
     Public Sub SimulateParentage_RUG(ByVal mmNFemalesPerStock As Integer, ByVal WStocks() As Double, ByVal mmNOffspring As Integer, ByVal NeToN As Double, ByVal m As Double)
         'variance in family size following random union of gametes
@@ -1824,6 +1832,13 @@ Public Class CParentsOffspring
             NFemalesPerStock(j) = mmNFemalesPerStock
             NMalesPerStock(j) = mmNFemalesPerStock
         Next j
+        ' Adults are numbered stock by stock, as FemaleIndex and MaleIndex count them.
+        ReDim FemaleStockIDs(0 To NAdultFemalesSampled - 1)
+        ReDim MaleStockIDs(0 To NAdultMalesSampled - 1)
+        For i = 0 To NAdultFemalesSampled - 1
+            FemaleStockIDs(i) = i \ mmNFemalesPerStock
+            MaleStockIDs(i) = i \ mmNFemalesPerStock
+        Next i
 
         ReDim pd(0 To mNStocks - 1)
         For drws = 0 To mNStocks - 1
@@ -1879,9 +1894,11 @@ Public Class CParentsOffspring
 
                 DamStockName = "F" & DamStock + 1
             Else
-                ' Index N is the unknown-dam slot, matching the "Unk" entry of FemaleIDs.
+                ' Index N is the unknown-dam slot, matching the "Unk" entry of FemaleIDs. An
+                ' unknown dam has no stock.
                 DamStock = NAdultFemalesSampled  'this corresponds to Unk
                 DamStockName = "Unk"
+                TempDam = -1
             End If
 
             If (RandomNumbers.RandomDouble > m) Then
@@ -1897,6 +1914,7 @@ Public Class CParentsOffspring
             Else
                 SireStock = NAdultMalesSampled  'this corresponds to Unknown
                 SireStockName = "Unk"
+                TempSire = -1
             End If
 
             'determine the total number of males and females produced by the crosses
@@ -2266,7 +2284,7 @@ Public Class CParentsOffspring
         Dim iterations As Integer
 
         For j = 0 To NAdultFemalesSampled - 1
-            For k = 0 To NFemalesPerStock(0) - 1
+            For k = 0 To NAdultMalesSampled - 1
                 For i = 0 To NOffspring - 1  'set-up the numerator
                     UijkNew(j, k, i) = 1
                     For mth = 0 To NLoci - 1 'for this parentage triplet, include the probability of occurrence for each locus
@@ -3252,6 +3270,11 @@ triplet_exit:
             .mMaleIDs = MaleIDs
             .mFemaleIDS = FemaleIDs
             .mOffspringIDs = OffspringIDs
+            ' Values cached from earlier data are worked out again for this file.
+            .mAlleleFrequenciesRM = Nothing
+            .mMaxL_IndIDs = 0
+            .mMaxL_AdultIDs = 0
+            .mMaxL_OffspringIDs = 0
         End With
 
         Return True

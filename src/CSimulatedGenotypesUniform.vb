@@ -136,6 +136,7 @@ Public Class CSimulatedGenotypesUniform
 
         mNLoci = mmNLoci
         mNInds = mmNInds
+        mMaxNAlleles = 0
 
         ReDim tempAlleleFreqs(mmNAlleles - 1)
         'memory space for genotypes

@@ -1366,7 +1366,13 @@ Public Class frmMykissMain
 
         ' Only rtbOutput is saved, as plain text. Results shown in the Input tab are not written
         ' by this command.
-        Me.rtbOutput.SaveFile(sFile, RichTextBoxStreamType.PlainText)
+        Try
+            Me.rtbOutput.SaveFile(sFile, RichTextBoxStreamType.PlainText)
+        Catch ex As Exception
+            MessageBox.Show("MYKISS was unable to write the output to " & sFile & "." & vbCrLf & vbCrLf & ex.Message, "MYKISS", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Busy = False
+            Exit Sub
+        End Try
 
         MessageBox.Show("Done                  ", "MYKISS", MessageBoxButtons.OK, MessageBoxIcon.Information)
 

@@ -60,6 +60,14 @@ Public Class frmSimulationEmpiricalData
 
         Try
             PMissing = CDbl(txtPMissing.Text)
+            ' A proportion below 1: the simulation divides the sampled adults by 1 - PMissing.
+            If PMissing < 0 Then
+                Err.Raise(9999)
+            End If
+
+            If PMissing >= 1 Then
+                Err.Raise(9999)
+            End If
         Catch ex As Exception
             MessageBox.Show("There was a problem reading the proportion of adults that were not sampled.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             txtPMissing.Select()

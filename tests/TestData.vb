@@ -18,3 +18,32 @@ Public Module TestData
     End Function
 
 End Module
+
+''' <summary>
+''' While it lives, answers the modal dialogs that a command opens: a file dialog gets strFile in
+''' its name box, then each dialog takes its default button.
+''' </summary>
+Public Class DialogAnswerer
+    Implements IDisposable
+
+    Private WithEvents tmrAnswer As New Timer With {.Interval = 100, .Enabled = True}
+    Private ReadOnly strFile As String
+
+    Public Sub New(Optional ByVal strFile As String = "")
+        Me.strFile = strFile
+    End Sub
+
+    Private Sub tmrAnswer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAnswer.Tick
+        For Each frm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If Not frm.Modal OrElse frm.AcceptButton Is Nothing Then Continue For
+            Dim cmbName As ComboBox = frm.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+            If cmbName IsNot Nothing Then cmbName.Text = strFile
+            frm.AcceptButton.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmrAnswer.Dispose()
+    End Sub
+
+End Class
