@@ -378,7 +378,7 @@ Public Class CParentsOffspring
         Dim Fg2 As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim mth As Integer
+        Dim locus As Integer
         Dim offspring_k As Integer
 
         'loop   '   for each offspring
@@ -398,13 +398,13 @@ Public Class CParentsOffspring
 
                     Dim Pjkm As Double = 1
                     'loop   '   for each locus
-                    For mth = 0 To NLoci - 1
-                        Mg1 = GenotypesMales(Fj, mth, 0)
-                        Mg2 = GenotypesMales(Fj, mth, 1)
-                        Fg1 = GenotypesFemales(Mj, mth, 0)
-                        Fg2 = GenotypesFemales(Mj, mth, 1)
-                        Dim OffspringA As Integer = GenotypesOffspring(offspring_k, mth, 0)
-                        Dim OffspringB As Integer = GenotypesOffspring(offspring_k, mth, 1)
+                    For locus = 0 To NLoci - 1
+                        Mg1 = GenotypesMales(Fj, locus, 0)
+                        Mg2 = GenotypesMales(Fj, locus, 1)
+                        Fg1 = GenotypesFemales(Mj, locus, 0)
+                        Fg2 = GenotypesFemales(Mj, locus, 1)
+                        Dim OffspringA As Integer = GenotypesOffspring(offspring_k, locus, 0)
+                        Dim OffspringB As Integer = GenotypesOffspring(offspring_k, locus, 1)
 
                         Pjkm = Pjkm * RelatednessCalculations.TransmissionProbability(Fg1, Fg2, Mg1, Mg2, OffspringA, OffspringB)
 
@@ -485,7 +485,7 @@ Public Class CParentsOffspring
         Dim pjka As Double
         Dim pkb As Double
         Dim p As Double
-        Dim mth As Integer
+        Dim locus As Integer
 
         Dim i As Integer
         Dim j As Integer
@@ -592,23 +592,23 @@ Public Class CParentsOffspring
                 Pjk = 1
 
                 ' The product over loci stops as soon as one locus gives 0.
-                For mth = 0 To NLoci - 1
+                For locus = 0 To NLoci - 1
 
-                    Fg1 = mGenotypesFemales(i, mth, 0)
-                    Fg2 = mGenotypesFemales(i, mth, 1)
-                    offA = GenotypesOffspring(k, mth, 0)
-                    offB = GenotypesOffspring(k, mth, 1)
+                    Fg1 = mGenotypesFemales(i, locus, 0)
+                    Fg2 = mGenotypesFemales(i, locus, 1)
+                    offA = GenotypesOffspring(k, locus, 0)
+                    offB = GenotypesOffspring(k, locus, 1)
 
                     ' The unknown sire's side uses the smoothed population frequencies of the
                     ' offspring's two alleles.
-                    trPFI = mAlleleFrequenciesRM(mth, offA)
-                    trPMI = mAlleleFrequenciesRM(mth, offB)
+                    trPFI = mAlleleFrequenciesRM(locus, offA)
+                    trPMI = mAlleleFrequenciesRM(locus, offB)
 
                     Pjk = Pjk * RelatednessCalculations.TransmissionProbability_OneParentUnknown(Fg1, Fg2, offA, offB, trPFI, trPMI)
 
                     If Pjk = 0 Then Exit For
 
-                Next mth   'loops for locus
+                Next locus   'loops for locus
 
                 CidsP = CidsP + PoC_ijk * Pjk
 
@@ -620,7 +620,7 @@ Public Class CParentsOffspring
 
             pjka = 1
 
-            For mth = 0 To NLoci - 1
+            For locus = 0 To NLoci - 1
                 Err.Raise(9999)
                 If pjka = 0 Then Err.Raise(9999)
             Next
@@ -747,14 +747,14 @@ Public Class CParentsOffspring
     Public Function EstimateRelativeFitness_Exclusion() As Double()
         'performs a tally of the number of offspring that can not be produced by any dam/sire pairing
 
-        Dim TriplotPossible As Boolean
-        Dim IncludedMothers(,,) As Boolean
-        ReDim IncludedMothers(0 To NAdultMalesSampled, 0 To NAdultFemalesSampled, 0 To NOffspring - 1)
+        Dim TripletPossible As Boolean
+        Dim ExcludedPairs(,,) As Boolean
+        ReDim ExcludedPairs(0 To NAdultMalesSampled, 0 To NAdultFemalesSampled, 0 To NOffspring - 1)
 
         ' for each offspring
         ' for each male
         ' for each female
-        ' sets up IncludedMothers(,,) so that the array tells us which
+        ' sets up ExcludedPairs(,,) so that the array tells us which
         'pairs of parents can not be the parents of the offspring individual (True), considering only coding loci
         Dim offs As Integer
         Dim Mg1 As Integer
@@ -772,7 +772,7 @@ Public Class CParentsOffspring
             For j = 0 To NAdultFemalesSampled - 1
                 For offs = 0 To NOffspring - 1
 
-                    IncludedMothers(k, j, offs) = False
+                    ExcludedPairs(k, j, offs) = False
 
                     For i = 0 To NLoci - 1
                         Fg1 = GenotypesFemales(j, i, 0)
@@ -782,10 +782,10 @@ Public Class CParentsOffspring
                         Offa = GenotypesOffspring(offs, i, 0)
                         Offb = GenotypesOffspring(offs, i, 1)
 
-                        TriplotPossible = RelatednessCalculations.ParentageTripletPossible(Fg1, Fg2, Offa, Offb, Mg1, Mg2)
+                        TripletPossible = RelatednessCalculations.ParentageTripletPossible(Fg1, Fg2, Offa, Offb, Mg1, Mg2)
 
-                        If TriplotPossible = False Then
-                            IncludedMothers(k, j, offs) = True
+                        If TripletPossible = False Then
+                            ExcludedPairs(k, j, offs) = True
                             Exit For
                         End If
                     Next i
@@ -798,7 +798,7 @@ Public Class CParentsOffspring
         Dim TempNMales As Integer
         Dim female As Boolean
         Dim StockI As Integer
-        Dim StocK As Integer
+        Dim Stock As Integer
         Dim TempStockOfMale As Integer
         Dim AlternateMalePoolExists As Boolean
 
@@ -811,7 +811,7 @@ Public Class CParentsOffspring
             For j = 0 To NAdultFemalesSampled - 1
                 female = False
                 For k = 0 To NAdultMalesSampled - 1
-                    If IncludedMothers(k, j, offs) = False Then
+                    If ExcludedPairs(k, j, offs) = False Then
                         female = True
                         StockI = FemaleStockIDs(j)
                         Exit For
@@ -825,13 +825,13 @@ Public Class CParentsOffspring
             End If
 
             TempNMales = 0
-            For StocK = 0 To NStocks - 1
-                For k = 0 To NMalesPerStock(StocK) - 1
+            For Stock = 0 To NStocks - 1
+                For k = 0 To NMalesPerStock(Stock) - 1
                     AlternateMalePoolExists = False
                     For j = 0 To NAdultFemalesSampled - 1
-                        If IncludedMothers(MaleIndex(StocK, k), j, offs) = False Then
+                        If ExcludedPairs(MaleIndex(Stock, k), j, offs) = False Then
                             AlternateMalePoolExists = True
-                            TempStockOfMale = StocK
+                            TempStockOfMale = Stock
                             Exit For
                         End If
                     Next
@@ -847,13 +847,13 @@ Public Class CParentsOffspring
 
         ' Each tally is divided by stock 0's tally before that tally is set to 1. Stock 0
         ' needs a nonzero tally, or the ratios become infinite or NaN.
-        For StocK = 1 To NStocks - 1
+        For Stock = 1 To NStocks - 1
             'this* gives us the proportional change in the number of individuals based on exclusive matches.
-            ExclusiveOffsp(StocK) = ExclusiveOffsp(StocK) / ExclusiveOffsp(0)
+            ExclusiveOffsp(Stock) = ExclusiveOffsp(Stock) / ExclusiveOffsp(0)
 
             'this converts the relative fitness of the stock with the most females to 0, into differences
             '(delta w) relative tot he stock w/ the most females, which is 1.
-        Next StocK
+        Next Stock
         ExclusiveOffsp(0) = 1
 
         Return ExclusiveOffsp
@@ -1021,7 +1021,7 @@ Public Class CParentsOffspring
         Dim f_temp As Double
         Dim i As Integer
         Dim j As Integer
-        Dim mth As Integer
+        Dim nextlo As Integer
         Dim iterations As Integer
         Dim nitems As Integer
         Dim nvars As Integer
@@ -1083,10 +1083,10 @@ Public Class CParentsOffspring
             '
             hi = 0
             If y_j(1) > y_j(2) Then
-                mth = 1
+                nextlo = 1
                 lo = 0
             Else
-                mth = 0
+                nextlo = 0
                 lo = 1
             End If
             For i = 0 To nitems - 1
@@ -1094,10 +1094,10 @@ Public Class CParentsOffspring
                 ' highest.
                 If y_j(i) <= y_j(hi) Then hi = i
                 If y_j(i) > y_j(lo) Then
-                    mth = lo
+                    nextlo = lo
                     lo = i
                 Else
-                    If y_j(i) > y_j(mth) And i <> lo Then mth = i
+                    If y_j(i) > y_j(nextlo) And i <> lo Then nextlo = i
                 End If
             Next
 
@@ -1126,13 +1126,13 @@ Public Class CParentsOffspring
             '
             ' First extrapolate by a factor =-1 through the face of the simplex across from
             ' the worst point, i.e., reflect the simplex from the worst point.
-            Dim fac_1 As Double = -1
-            Dim fae_1 As Double
-            Dim fae_2 As Double
-            fae_1 = (1 - fac_1) / nvars
-            fae_2 = fae_1 - fac_1
+            Dim fac As Double = -1
+            Dim fac1 As Double
+            Dim fac2 As Double
+            fac1 = (1 - fac) / nvars
+            fac2 = fac1 - fac
             For j = 0 To nvars - 1
-                x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
 
             Next
             For i = 0 To nvars
@@ -1160,11 +1160,11 @@ Public Class CParentsOffspring
                 '
                 ' Try additional extrapolation by factor 2
                 '
-                fac_1 = 2
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac = 2
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
 
@@ -1190,17 +1190,17 @@ Public Class CParentsOffspring
 
                     Next
                 End If
-            ElseIf (y_try >= y_j(mth)) Then
+            ElseIf (y_try >= y_j(nextlo)) Then
                 '
                 ' The reflected point is worse than the second highest, so look for an intermediate
                 ' lower point, i.e., do a one-dimensional contraction
                 '
                 y_save = y_j(lo)
-                fac_1 = 0.5
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac = 0.5
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
                 For i = 0 To nvars
@@ -1271,7 +1271,7 @@ Public Class CParentsOffspring
         Dim f_temp As Double
         Dim i As Integer
         Dim j As Integer
-        Dim mth As Integer
+        Dim nextlo As Integer
         Dim iterations As Integer
         Dim nitems As Integer
         Dim nvars As Integer
@@ -1348,19 +1348,19 @@ Public Class CParentsOffspring
             '
             hi = 0
             If y_j(1) > y_j(2) Then
-                mth = 1
+                nextlo = 1
                 lo = 0
             Else
-                mth = 0
+                nextlo = 0
                 lo = 1
             End If
             For i = 0 To nitems - 1
                 If y_j(i) <= y_j(hi) Then hi = i
                 If y_j(i) > y_j(lo) Then
-                    mth = lo
+                    nextlo = lo
                     lo = i
                 Else
-                    If y_j(i) > y_j(mth) And i <> lo Then mth = i
+                    If y_j(i) > y_j(nextlo) And i <> lo Then nextlo = i
                 End If
             Next
 
@@ -1389,13 +1389,13 @@ Public Class CParentsOffspring
             '
             ' First extrapolate by a factor =-1 through the face of the simplex across from
             ' the worst point, i.e., reflect the simplex from the worst point.
-            Dim fac_1 As Double = -1
-            Dim fae_1 As Double
-            Dim fae_2 As Double
-            fae_1 = (1 - fac_1) / nvars
-            fae_2 = fae_1 - fac_1
+            Dim fac As Double = -1
+            Dim fac1 As Double
+            Dim fac2 As Double
+            fac1 = (1 - fac) / nvars
+            fac2 = fac1 - fac
             For j = 0 To nvars - 1
-                x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
 
             Next
             For i = 0 To nvars
@@ -1423,11 +1423,11 @@ Public Class CParentsOffspring
                 '
                 ' Try additional extrapolation by factor 2
                 '
-                fac_1 = 2
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac = 2
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
 
@@ -1453,17 +1453,17 @@ Public Class CParentsOffspring
 
                     Next
                 End If
-            ElseIf (y_try >= y_j(mth)) Then
+            ElseIf (y_try >= y_j(nextlo)) Then
                 '
                 ' The reflected point is worse than the second highest, so look for an intermediate
                 ' lower point, i.e., do a one-dimensional contraction
                 '
                 y_save = y_j(lo)
-                fac_1 = 0.5
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac = 0.5
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
                 For i = 0 To nvars
@@ -1537,7 +1537,7 @@ Public Class CParentsOffspring
         Dim f_temp As Double
         Dim i As Integer
         Dim j As Integer
-        Dim mth As Integer
+        Dim nextlo As Integer
         Dim iterations As Integer
         Dim nitems As Integer
         Dim nvars As Integer
@@ -1605,23 +1605,23 @@ Public Class CParentsOffspring
             '
             hi = 0
             If y_j(1) > y_j(2) Then
-                mth = 1
+                nextlo = 1
                 lo = 0
             Else
-                mth = 0
+                nextlo = 0
                 lo = 1
             End If
             For i = 0 To nitems - 1
                 ' After this loop, hi is the index of the smallest value (the best vertex) and
-                ' lo the index of the largest (the worst). mth is the vertex compared against
+                ' lo the index of the largest (the worst). nextlo is the vertex compared against
                 ' as second-worst. The routine minimizes, so p(hi) is the point returned on
                 ' exit.
                 If y_j(i) <= y_j(hi) Then hi = i
                 If y_j(i) > y_j(lo) Then
-                    mth = lo
+                    nextlo = lo
                     lo = i
                 Else
-                    If y_j(i) > y_j(mth) And i <> lo Then mth = i
+                    If y_j(i) > y_j(nextlo) And i <> lo Then nextlo = i
                 End If
             Next
 
@@ -1658,17 +1658,17 @@ Public Class CParentsOffspring
             '
             ' First extrapolate by a factor =-1 through the face of the simplex across from
             ' the worst point, i.e., reflect the simplex from the worst point.
-            Dim fac_1 As Double = -1
-            Dim fae_1 As Double
-            Dim fae_2 As Double
-            ' fae_1 and fae_2 place the trial point on the line from the worst vertex through
-            ' the centroid of the others. With nvars = 2 and fac_1 = -1 they are 1 and 2, so x
+            Dim fac As Double = -1
+            Dim fac1 As Double
+            Dim fac2 As Double
+            ' fac1 and fac2 place the trial point on the line from the worst vertex through
+            ' the centroid of the others. With nvars = 2 and fac = -1 they are 1 and 2, so x
             ' = psum - 2·p(lo) = a + b - w. This is the worst vertex w reflected through the
             ' midpoint of the other two vertices, a and b.
-            fae_1 = (1 - fac_1) / nvars
-            fae_2 = fae_1 - fac_1
+            fac1 = (1 - fac) / nvars
+            fac2 = fac1 - fac
             For j = 0 To nvars - 1
-                x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
 
             Next
             For i = 0 To nvars
@@ -1696,15 +1696,15 @@ Public Class CParentsOffspring
                 '
                 ' Try additional extrapolation by factor 2
                 '
-                fac_1 = 2
-                ' With fac_1 = 2 and nvars = 2 the factors are -0.5 and -2.5. p(lo) normally
+                fac = 2
+                ' With fac = 2 and nvars = 2 the factors are -0.5 and -2.5. p(lo) normally
                 ' holds the reflected point r at this stage, so x = 2r - c, where c is the
                 ' midpoint of the other two vertices. The new point lies twice as far from c
                 ' as r does.
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
 
@@ -1730,20 +1730,20 @@ Public Class CParentsOffspring
 
                     Next
                 End If
-            ElseIf (y_try >= y_j(mth)) Then
+            ElseIf (y_try >= y_j(nextlo)) Then
                 '
                 ' The reflected point is worse than the second highest, so look for an intermediate
                 ' lower point, i.e., do a one-dimensional contraction
                 '
                 y_save = y_j(lo)
-                fac_1 = 0.5
-                ' With fac_1 = 0.5 and nvars = 2 the factors are 0.25 and -0.25. This gives x
+                fac = 0.5
+                ' With fac = 0.5 and nvars = 2 the factors are 0.25 and -0.25. This gives x
                 ' = (c + p(lo)) / 2, halfway between the current worst vertex and the midpoint
                 ' of the other two.
-                fae_1 = (1 - fac_1) / nvars
-                fae_2 = fae_1 - fac_1
+                fac1 = (1 - fac) / nvars
+                fac2 = fac1 - fac
                 For j = 0 To nvars - 1
-                    x_temp(j) = psum(j) * fae_1 - p(lo, j) * fae_2
+                    x_temp(j) = psum(j) * fac1 - p(lo, j) * fac2
                 Next
 
                 For i = 0 To nvars
@@ -2280,23 +2280,23 @@ Public Class CParentsOffspring
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim mth As Integer
+        Dim locus As Integer
         Dim iterations As Integer
 
         For j = 0 To NAdultFemalesSampled - 1
             For k = 0 To NAdultMalesSampled - 1
                 For i = 0 To NOffspring - 1  'set-up the numerator
                     UijkNew(j, k, i) = 1
-                    For mth = 0 To NLoci - 1 'for this parentage triplet, include the probability of occurrence for each locus
-                        Fg1 = GenotypesFemales(j, mth, 0)
-                        Fg2 = GenotypesFemales(j, mth, 1)
-                        Mg1 = GenotypesMales(k, mth, 0)
-                        Mg2 = GenotypesMales(k, mth, 1)
-                        Offa = GenotypesOffspring(i, mth, 0)
-                        Offb = GenotypesOffspring(i, mth, 1)
+                    For locus = 0 To NLoci - 1 'for this parentage triplet, include the probability of occurrence for each locus
+                        Fg1 = GenotypesFemales(j, locus, 0)
+                        Fg2 = GenotypesFemales(j, locus, 1)
+                        Mg1 = GenotypesMales(k, locus, 0)
+                        Mg2 = GenotypesMales(k, locus, 1)
+                        Offa = GenotypesOffspring(i, locus, 0)
+                        Offb = GenotypesOffspring(i, locus, 1)
 
                         UijkNew(j, k, i) = UijkNew(j, k, i) * RelatednessCalculations.TransmissionProbability(Fg1, Fg2, Mg1, Mg2, Offa, Offb)
-                    Next mth
+                    Next locus
 
                 Next 'i
 
@@ -3077,42 +3077,42 @@ offspring_next_locus:
 
             TotalTransitionPr = 1
             LocusIndex = 0
-            Dim mth As Integer
+            Dim locus As Integer
             Dim locStates As Integer
 
-            For mth = 0 To NLoci - 1
-                locStates = mNAlleles(mth)
+            For locus = 0 To NLoci - 1
+                locStates = mNAlleles(locus)
                 'each row is used to represent a locus
                 'skip to the next locus if the female has not been amplified
-                A = mGenotypesFemales(Dam, mth, 0)
+                A = mGenotypesFemales(Dam, locus, 0)
                 If A = -1 Then GoTo next_locus  'the locus has not been amplified. if either allele is a -1, then the locus has not been amplified
-                B = mGenotypesFemales(Dam, mth, 1)
+                B = mGenotypesFemales(Dam, locus, 1)
                 If B = -1 Then GoTo next_locus
 
                 'skip this locus if a parent has not been amplified
-                If mGenotypesMales(Sire, mth, 0) = -1 Then GoTo next_locus
-                If mGenotypesMales(Sire, mth, 1) = -1 Then GoTo next_locus
-                If GenotypesOffspring(Offspring, mth, 0) = -1 Then GoTo next_locus
-                If GenotypesOffspring(Offspring, mth, 1) = -1 Then GoTo next_locus
+                If mGenotypesMales(Sire, locus, 0) = -1 Then GoTo next_locus
+                If mGenotypesMales(Sire, locus, 1) = -1 Then GoTo next_locus
+                If GenotypesOffspring(Offspring, locus, 0) = -1 Then GoTo next_locus
+                If GenotypesOffspring(Offspring, locus, 1) = -1 Then GoTo next_locus
 
 
                 LocusIndex = LocusIndex + 1
-                pAi = AlleleFrequenciesRM(mth, A)
-                pAj = AlleleFrequenciesRM(mth, B)
-                pAm = AlleleFrequenciesRM(mth, mGenotypesMales(Sire, mth, 0))
-                pAn = AlleleFrequenciesRM(mth, mGenotypesMales(Sire, mth, 1))
-                pAk = AlleleFrequenciesRM(mth, GenotypesOffspring(Offspring, mth, 0))
-                pAl = AlleleFrequenciesRM(mth, GenotypesOffspring(Offspring, mth, 1))
+                pAi = AlleleFrequenciesRM(locus, A)
+                pAj = AlleleFrequenciesRM(locus, B)
+                pAm = AlleleFrequenciesRM(locus, mGenotypesMales(Sire, locus, 0))
+                pAn = AlleleFrequenciesRM(locus, mGenotypesMales(Sire, locus, 1))
+                pAk = AlleleFrequenciesRM(locus, GenotypesOffspring(Offspring, locus, 0))
+                pAl = AlleleFrequenciesRM(locus, GenotypesOffspring(Offspring, locus, 1))
 
                 ' A locus with one allele carries no parentage information. It contributes 1
                 ' but still counts as scored.
                 If locStates = 1 Then
                     loctemp = 1
                 ElseIf e1 + e2 > 0 Then
-                    loctemp = TransmissionProbability_WangErrors(A, B, GenotypesMales(Sire, mth, 0), GenotypesMales(Sire, mth, 1), GenotypesOffspring(Offspring, mth, 0), _
-                        GenotypesOffspring(Offspring, mth, 1), pAi, pAj, pAm, pAn, pAk, pAl, e1, e2, locStates)
+                    loctemp = TransmissionProbability_WangErrors(A, B, GenotypesMales(Sire, locus, 0), GenotypesMales(Sire, locus, 1), GenotypesOffspring(Offspring, locus, 0), _
+                        GenotypesOffspring(Offspring, locus, 1), pAi, pAj, pAm, pAn, pAk, pAl, e1, e2, locStates)
                 Else
-                    loctemp = RelatednessCalculations.TransmissionProbability(A, B, mGenotypesMales(Sire, mth, 0), mGenotypesMales(Sire, mth, 1), GenotypesOffspring(Offspring, mth, 0), GenotypesOffspring(Offspring, mth, 1))
+                    loctemp = RelatednessCalculations.TransmissionProbability(A, B, mGenotypesMales(Sire, locus, 0), mGenotypesMales(Sire, locus, 1), GenotypesOffspring(Offspring, locus, 0), GenotypesOffspring(Offspring, locus, 1))
                 End If
 
                 If loctemp = 0 Then
@@ -3125,12 +3125,12 @@ offspring_next_locus:
                     TotalTransitionPr = TotalTransitionPr * loctemp
                 End If
 next_locus:
-            Next mth
+            Next locus
 triplet_exit:
 
             If LocusIndex < NLoci Then
                 ' Same rescaling to NLoci loci as in the full transition array.
-                TotalTransitionPr = TotalTransitionPr ^ (CDbl(NLoci) / CDbl(LocusIndex))
+                TotalTransitionPr = TotalTransitionPr ^ (NLoci / LocusIndex)
             End If
 
             TransitionProbabilityForTriplet_WangErrors = TotalTransitionPr
@@ -3245,12 +3245,12 @@ triplet_exit:
         'assumes that all possible parents can mate
         ReDim MatingArray(0 To NFemales, 0 To NMales)
         Dim f As Integer
-        Dim mth As Integer
+        Dim m As Integer
         ' Replaces any earlier mating array with one that allows all pairs, unknown parents
         ' included. OpenMatingArrayFile can narrow it afterwards.
         For f = 0 To NFemales
-            For mth = 0 To NMales
-                MatingArray(f, mth) = True
+            For m = 0 To NMales
+                MatingArray(f, m) = True
             Next
         Next
 
@@ -3521,17 +3521,17 @@ offspring_next_locus:
 
     End Sub
     Public Function ExclusionProbabilitiesToString() As String
-        Dim mth As Integer
+        Dim locus As Integer
         Dim StringTemp As New Text.StringBuilder
         Dim PTemp As Double
         Dim Ptotal As Double = 1
 
-        For mth = 0 To NLoci - 1
-            PTemp = PExclusionParents_Locus(mth)
+        For locus = 0 To NLoci - 1
+            PTemp = PExclusionParents_Locus(locus)
             ' The combined exclusion is 1 minus the product of per-locus non-exclusion.
             ' Example: 0.5 and 0.6 give 1 - 0.5·0.4 = 0.8.
             Ptotal = Ptotal * (1 - PTemp)
-            StringTemp.Append(LocusIDs(mth) & "    " & Format(PTemp, "0.0000") & vbNewLine)
+            StringTemp.Append(LocusIDs(locus) & "    " & Format(PTemp, "0.0000") & vbNewLine)
         Next
 
         Ptotal = 1 - Ptotal
@@ -3621,18 +3621,17 @@ offspring_next_locus:
 
         Dim m As Integer
         Dim ImproperPairings(,) As Integer
-        Dim mth As Integer
+        Dim locus As Integer
         Dim Mg1 As Integer
         Dim Mg2 As Integer
         Dim Fg1 As Integer
         Dim Fg2 As Integer
-        Dim offort1 As Integer
-        Dim offort2 As Integer
+        Dim offA As Integer
+        Dim offB As Integer
         Dim sum As Integer
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim p As Double
 
         'for each offspring
         For i = 0 To NOffspring - 1
@@ -3645,18 +3644,18 @@ offspring_next_locus:
                 ' for each potential father
                 For k = 0 To NAdultMalesSampled - 1
                     ' for each loci
-                    For mth = 0 To NLoci - 1
-                        Fg1 = GenotypesFemales(j, mth, 0)
-                        Fg2 = GenotypesFemales(j, mth, 1)
-                        Mg1 = GenotypesMales(k, mth, 0)
-                        Mg2 = GenotypesMales(k, mth, 1)
-                        offort1 = GenotypesOffspring(i, mth, 0)
-                        offort2 = GenotypesOffspring(i, mth, 1)
+                    For locus = 0 To NLoci - 1
+                        Fg1 = GenotypesFemales(j, locus, 0)
+                        Fg2 = GenotypesFemales(j, locus, 1)
+                        Mg1 = GenotypesMales(k, locus, 0)
+                        Mg2 = GenotypesMales(k, locus, 1)
+                        offA = GenotypesOffspring(i, locus, 0)
+                        offB = GenotypesOffspring(i, locus, 1)
 
-                        If Not RelatednessCalculations.ParentageTripletPossible(Fg1, Fg2, offort1, offort2, Mg1, Mg2) Then
+                        If Not RelatednessCalculations.ParentageTripletPossible(Fg1, Fg2, offA, offB, Mg1, Mg2) Then
                             ImproperPairings(j, k) = ImproperPairings(j, k) + 1
                         End If
-                    Next mth
+                    Next locus
                     'beginning of modification: March 25 2007 to exclude individuals that are in the genotype
 
                     If FemaleIDs(j) = OffspringIDs(i) Then ImproperPairings(j, k) = NLoci
@@ -3682,8 +3681,7 @@ offspring_next_locus:
                             Fathers(i, sum) = k
                             Mismatches(i, sum) = m
                             ' The listed likelihood uses fixed rates e1 = 0.01 and e2 = 0.005.
-                            p = TransitionProbabilityForTriplet_WangErrors(j, k, i, 0.01, 0.005)
-                            TransitionProbabilities(i, sum) = p
+                            TransitionProbabilities(i, sum) = TransitionProbabilityForTriplet_WangErrors(j, k, i, 0.01, 0.005)
                             sum = sum + 1
                             ' Once ten pairs are found, the scan moves to the next offspring.
                             If sum = 10 Then GoTo found_pairs
@@ -3709,38 +3707,34 @@ found_pairs:
 
         Dim FirstTriplet As Boolean
 
-        Dim mth As Integer
+        Dim locus As Integer
         Dim Mg1 As Integer
         Dim Mg2 As Integer
         Dim Fg1 As Integer
         Dim Fg2 As Integer
-        Dim offort1 As Integer
-        Dim offort2 As Integer
+        Dim offA As Integer
+        Dim offB As Integer
 
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
 
-        Dim faint As Boolean
-        Dim fainj As Double
-
         'for each offspring
         For i = 0 To (NOffspring - 1)
-            faint = False
             For j = 0 To (NAdultFemalesSampled - 1)
 
                 ImproperPairings = 0
-                For mth = 0 To NLoci - 1
+                For locus = 0 To NLoci - 1
 
-                    Fg1 = mGenotypesFemales(j, mth, 0)
-                    Fg2 = mGenotypesFemales(j, mth, 1)
-                    offort1 = GenotypesOffspring(i, mth, 0)
-                    offort2 = GenotypesOffspring(i, mth, 1)
+                    Fg1 = mGenotypesFemales(j, locus, 0)
+                    Fg2 = mGenotypesFemales(j, locus, 1)
+                    offA = GenotypesOffspring(i, locus, 0)
+                    offB = GenotypesOffspring(i, locus, 1)
 
-                    If Not RelatednessCalculations.ParentagePairPossible(Fg1, Fg2, offort1, offort2) Then
+                    If Not RelatednessCalculations.ParentagePairPossible(Fg1, Fg2, offA, offB) Then
                         ImproperPairings = ImproperPairings + 1
                     End If
-                Next mth
+                Next locus
 
                 ' Records the female index before sorting reorders the row.
                 Mothers(i, j) = j
@@ -3784,45 +3778,41 @@ found_pairs:
 
         Dim FirstTriplet As Boolean
 
-        Dim mth As Integer
+        Dim locus As Integer
         Dim Mg1 As Integer
         Dim Mg2 As Integer
         Dim Fg1 As Integer
         Dim Fg2 As Integer
-        Dim offort1 As Integer
-        Dim offort2 As Integer
+        Dim offA As Integer
+        Dim offB As Integer
 
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
 
-        Dim faint As Boolean
-        Dim fainj As Double
-
         'for each offspring
         For i = 0 To (NOffspring - 1)
-            faint = False
             For j = 0 To (NAdultMalesSampled - 1)
                 ImproperPairings = 0
-                For mth = 0 To (NLoci - 1)
+                For locus = 0 To (NLoci - 1)
 
-                    Mg1 = mGenotypesMales(j, mth, 0)
+                    Mg1 = mGenotypesMales(j, locus, 0)
                     If Mg1 = -1 Then GoTo next_locus
 
-                    Mg2 = mGenotypesMales(j, mth, 1)
+                    Mg2 = mGenotypesMales(j, locus, 1)
                     If Mg2 = -1 Then GoTo next_locus
 
-                    offort1 = GenotypesOffspring(i, mth, 0)
-                    If offort1 = -1 Then GoTo next_locus
+                    offA = GenotypesOffspring(i, locus, 0)
+                    If offA = -1 Then GoTo next_locus
 
-                    offort2 = GenotypesOffspring(i, mth, 1)
-                    If offort2 = -1 Then GoTo next_locus
+                    offB = GenotypesOffspring(i, locus, 1)
+                    If offB = -1 Then GoTo next_locus
 
-                    If Not RelatednessCalculations.ParentagePairPossible(Mg1, Mg2, offort1, offort2) Then
+                    If Not RelatednessCalculations.ParentagePairPossible(Mg1, Mg2, offA, offB) Then
                         ImproperPairings = ImproperPairings + 1
                     End If
 next_locus:
-                Next mth
+                Next locus
 
                 Fathers(i, j) = j
 
@@ -4191,7 +4181,7 @@ next_locus:
         Dim B As Integer
         Dim locStates As Integer
         Dim i As Integer
-        Dim mth As Integer
+        Dim locus As Integer
         Dim offs As Integer
         Dim LocusIndex As Integer
         Dim pAk As Double
@@ -4199,17 +4189,17 @@ next_locus:
 
         For offs = 0 To NOffspring - 1
             LocusIndex = 0
-            For mth = 0 To NLoci - 1
-                locStates = NAlleles(mth)
+            For locus = 0 To NLoci - 1
+                locStates = NAlleles(locus)
 
-                A = GenotypesOffspring(offs, mth, 0)
+                A = GenotypesOffspring(offs, locus, 0)
                 If A = -1 Then GoTo next_locus
-                B = GenotypesOffspring(offs, mth, 1)
+                B = GenotypesOffspring(offs, locus, 1)
                 If B = -1 Then GoTo next_locus
 
                 LocusIndex = LocusIndex + 1
-                pAk = AlleleFrequenciesRM(mth, A)
-                pAl = AlleleFrequenciesRM(mth, B)
+                pAk = AlleleFrequenciesRM(locus, A)
+                pAl = AlleleFrequenciesRM(locus, B)
                 pHW = 0
                 If e1 + e2 > 0 Then
                     'calculate the probability of genotype A/B under Hardy-Weinberg, allowing for errors
