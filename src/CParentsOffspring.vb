@@ -1807,16 +1807,16 @@ Public Class CParentsOffspring
         'NeToN: the Ne / N ratio (Ne is the effective and N is the total number of adults)
         'm: the percent of missing Dam and Sire individuals
 
-        Dim DamStock As Integer
-        Dim TempSire As Integer
-        Dim TempDam As Integer
+        Dim Dam As Integer
         Dim SireStock As Integer
-        Dim SumFitness As Double = 0, NOffsprint As Double
+        Dim DamStock As Integer
+        Dim Sire As Integer
+        Dim SumFitness As Double = 0
         Dim offs As Integer, drwd As Integer, drws As Integer, i As Integer
         Dim Prob As Double, theta_k As Double, alpha_ki As Double, NTotal As Double, Ne As Double
         Dim theta_j() As Double, alpha_all()() As Double
         Dim pd() As Double, ps()() As Double
-        Dim DamStockName As String = "", SireStockName As String = ""
+        Dim DamName As String = "", SireName As String = ""
 
         mNStocks = WStocks.Length
         NAdultMalesSampled = NStocks * mmNFemalesPerStock
@@ -1851,15 +1851,15 @@ Public Class CParentsOffspring
         Next
 
         NTotal = mmNFemalesPerStock
-        NOffsprint = NeToN * NTotal
+        Ne = NeToN * NTotal
         ReDim theta_j(0 To mmNFemalesPerStock - 1)
         For drwd = 0 To (mmNFemalesPerStock - 1)
             ' The same value for every individual. Example: N = 10 and NeToN = 0.5 give
-            ' NOffsprint = 5, theta_k = 19 / 5 - 1 = 2.8 and theta_j = 2 / 1.8, about 1.11. A
+            ' Ne = 5, theta_k = 19 / 5 - 1 = 2.8 and theta_j = 2 / 1.8, about 1.11. A
             ' lower NeToN raises theta_k, lowers the concentration and makes weights more
             ' uneven. theta_j is positive only while theta_k > 1, that is, while NeToN < (2N -
             ' 1) / (2N), which is 0.95 for N = 10.
-            theta_k = ((2 * NTotal - 1) / NOffsprint) - 1
+            theta_k = ((2 * NTotal - 1) / Ne) - 1
             theta_j(drwd) = 2 / (theta_k - 1)
         Next
 
@@ -1884,62 +1884,62 @@ Public Class CParentsOffspring
             ' each made unknown independently.
             If (RandomNumbers.RandomDouble > m) Then
                 'pick a random stock
-                TempDam = RandomNumbers.RandomNumberDistribution(pd)
+                DamStock = RandomNumbers.RandomNumberDistribution(pd)
 
                 'pick a random dam from the random stock
-                DamStock = RandomNumbers.RandomNumberDistribution(alpha_all(TempDam))
+                Dam = RandomNumbers.RandomNumberDistribution(alpha_all(DamStock))
 
                 ' Converts the within-stock draw to a global female index.
-                DamStock = FemaleIndex(TempDam, DamStock)
+                Dam = FemaleIndex(DamStock, Dam)
 
-                DamStockName = "F" & DamStock + 1
+                DamName = "F" & Dam + 1
             Else
                 ' Index N is the unknown-dam slot, matching the "Unk" entry of FemaleIDs. An
                 ' unknown dam has no stock.
-                DamStock = NAdultFemalesSampled  'this corresponds to Unk
-                DamStockName = "Unk"
-                TempDam = -1
+                Dam = NAdultFemalesSampled  'this corresponds to Unk
+                DamName = "Unk"
+                DamStock = -1
             End If
 
             If (RandomNumbers.RandomDouble > m) Then
                 'used for calculating stock-specific reproductive success
                 'pick a random stock
-                TempSire = RandomNumbers.RandomNumberDistribution(pd)
+                SireStock = RandomNumbers.RandomNumberDistribution(pd)
                 'pick a random Sire from the random stock
-                SireStock = RandomNumbers.RandomNumberDistribution(ps(TempSire))
+                Sire = RandomNumbers.RandomNumberDistribution(ps(SireStock))
 
-                SireStock = MaleIndex(TempSire, SireStock)
+                Sire = MaleIndex(SireStock, Sire)
 
-                SireStockName = "M" & SireStock + 1
+                SireName = "M" & Sire + 1
             Else
-                SireStock = NAdultMalesSampled  'this corresponds to Unknown
-                SireStockName = "Unk"
-                TempSire = -1
+                Sire = NAdultMalesSampled  'this corresponds to Unknown
+                SireName = "Unk"
+                SireStock = -1
             End If
 
             'determine the total number of males and females produced by the crosses
-            OffspringDamStocks(offs) = TempDam
-            OffspringSireStocks(offs) = TempSire
+            OffspringDamStocks(offs) = DamStock
+            OffspringSireStocks(offs) = SireStock
 
-            OffspringDams(offs) = DamStock
-            OffspringSires(offs) = SireStock
+            OffspringDams(offs) = Dam
+            OffspringSires(offs) = Sire
 
             ' Example: "F3xUnk".
-            mOffspringIDs(offs) = DamStockName & "x" & SireStockName
+            mOffspringIDs(offs) = DamName & "x" & SireName
 
             'counter for total number of offspring produced
-            RSMales(SireStock) = RSMales(SireStock) + 1
-            RSFemales(DamStock) = RSFemales(DamStock) + 1
+            RSMales(Sire) = RSMales(Sire) + 1
+            RSFemales(Dam) = RSFemales(Dam) + 1
         Next offs
 
-        For DamStock = 0 To NAdultFemalesSampled
+        For Dam = 0 To NAdultFemalesSampled
             ' Counts become shares of all offspring, unknown entry included.
-            RSFemales(DamStock) = RSFemales(DamStock) / NOffspring
-        Next DamStock
+            RSFemales(Dam) = RSFemales(Dam) / NOffspring
+        Next Dam
 
-        For SireStock = 0 To NAdultMalesSampled
-            RSMales(SireStock) = RSMales(SireStock) / NOffspring
-        Next SireStock
+        For Sire = 0 To NAdultMalesSampled
+            RSMales(Sire) = RSMales(Sire) / NOffspring
+        Next Sire
 
 
     End Sub
@@ -1955,8 +1955,8 @@ Public Class CParentsOffspring
         K1 = 1
         K2 = 0
 
-        Dim DamStock As Integer
-        Dim SireStock As Integer
+        Dim Dam As Integer
+        Dim Sire As Integer
         Dim SumFitness As Double = 0
         Dim offs As Integer, drws As Integer, i As Integer
         Dim NTotalFemales As Integer
@@ -1964,8 +1964,8 @@ Public Class CParentsOffspring
         Dim pd() As Double
         Dim ps() As Double
         Dim Mates() As Integer
-        Dim DamStockName As String = ""
-        Dim SireStockName As String = ""
+        Dim DamName As String = ""
+        Dim SireName As String = ""
 
         'total number of adults, including those that were not sampled
         NTotalFemales = CInt(mmNFemalesSampled / (1 - PMissing))
@@ -2040,44 +2040,44 @@ Public Class CParentsOffspring
 
         For offs = 0 To mmNOffspring - 1
             'pick a random dam, weighted by fitness
-            DamStock = RandomNumbers.RandomNumberDistribution(pd)
-            If DamStock <= (mmNFemalesSampled - 1) Then
-                DamStockName = "F" & (DamStock + 1)
+            Dam = RandomNumbers.RandomNumberDistribution(pd)
+            If Dam <= (mmNFemalesSampled - 1) Then
+                DamName = "F" & (Dam + 1)
             Else
-                DamStockName = "Unk"
+                DamName = "Unk"
             End If
 
             'the sire is the mate of the dam
-            SireStock = Mates(DamStock)
-            If SireStock <= (mmNMalesSampled - 1) Then
-                SireStockName = "M" & (SireStock + 1)
+            Sire = Mates(Dam)
+            If Sire <= (mmNMalesSampled - 1) Then
+                SireName = "M" & (Sire + 1)
             Else
-                SireStockName = "Unk"
+                SireName = "Unk"
             End If
 
             'IndividualID starts at zero
-            If DamStock > (mmNFemalesSampled - 1) Then DamStock = mmNFemalesSampled 'Unk
+            If Dam > (mmNFemalesSampled - 1) Then Dam = mmNFemalesSampled 'Unk
             ' Every unsampled parent collapses onto the one unknown index.
-            If SireStock > (mmNMalesSampled - 1) Then SireStock = mmNMalesSampled 'Unk
+            If Sire > (mmNMalesSampled - 1) Then Sire = mmNMalesSampled 'Unk
 
-            OffspringDams(offs) = DamStock
-            OffspringSires(offs) = SireStock
+            OffspringDams(offs) = Dam
+            OffspringSires(offs) = Sire
 
             ' Example: "7__F3xUnk" for offspring 7.
-            mOffspringIDs(offs) = offs + 1 & "__" & DamStockName & "x" & SireStockName
+            mOffspringIDs(offs) = offs + 1 & "__" & DamName & "x" & SireName
 
             'counter for total number of offspring produced
-            RSMales(SireStock) = RSMales(SireStock) + 1
-            RSFemales(DamStock) = RSFemales(DamStock) + 1
+            RSMales(Sire) = RSMales(Sire) + 1
+            RSFemales(Dam) = RSFemales(Dam) + 1
         Next offs
 
-        For DamStock = 0 To mmNFemalesSampled
-            RSFemales(DamStock) = RSFemales(DamStock) / mmNOffspring
-        Next DamStock
+        For Dam = 0 To mmNFemalesSampled
+            RSFemales(Dam) = RSFemales(Dam) / mmNOffspring
+        Next Dam
 
-        For SireStock = 0 To mmNMalesSampled
-            RSMales(SireStock) = RSMales(SireStock) / mmNOffspring
-        Next SireStock
+        For Sire = 0 To mmNMalesSampled
+            RSMales(Sire) = RSMales(Sire) / mmNOffspring
+        Next Sire
 
 
         With Me
@@ -2187,22 +2187,20 @@ Public Class CParentsOffspring
         Next indc
         mMaleIDs(NAdultMalesSampled) = "Unk"
 
-        Dim indexStock As Integer
-        Dim indexMale As Integer
-        Dim indexFemale As Integer
+        Dim indexSire As Integer
+        Dim indexDam As Integer
         Dim offs As Integer
         Dim a As Integer
 
         ReDim GenotypesOffspring(0 To mNOffspring - 1, 0 To mNLoci - 1, 0 To 1)
         For offs = 0 To mNOffspring - 1
-            ' indexMale holds the dam index and indexStock the sire index here.
-            indexMale = OffspringDams(offs)
-            indexStock = OffspringSires(offs)
-            If indexMale < NAdultFemalesSampled Then
+            indexDam = OffspringDams(offs)
+            indexSire = OffspringSires(offs)
+            If indexDam < NAdultFemalesSampled Then
                 For a = 0 To NLoci - 1
                     ' Allele slot 0 comes from the dam, one of her two alleles at random; slot
                     ' 1 comes from the sire.
-                    GenotypesOffspring(offs, a, 0) = GenotypesFemales(indexMale, a, RandomNumbers.Random01)
+                    GenotypesOffspring(offs, a, 0) = GenotypesFemales(indexDam, a, RandomNumbers.Random01)
                 Next 'a
             Else
                 ' An unknown dam's allele is drawn from sample 0.
@@ -2211,19 +2209,19 @@ Public Class CParentsOffspring
                     GenotypesOffspring(offs, a, 0) = GENEPOP.RandomlySelectedAllele(pop, a)
                 Next a
             End If
-            If indexStock < NAdultMalesSampled Then
+            If indexSire < NAdultMalesSampled Then
                 For a = 0 To NLoci - 1
-                    GenotypesOffspring(offs, a, 1) = GenotypesMales(indexStock, a, RandomNumbers.Random01)
+                    GenotypesOffspring(offs, a, 1) = GenotypesMales(indexSire, a, RandomNumbers.Random01)
                 Next 'a
             Else
                 ' An unknown sire's allele comes from the males' sample when the file has one.
                 If GENEPOP.NPops > 1 Then
-                    indexFemale = 1
+                    pop = 1
                 Else
-                    indexFemale = 0
+                    pop = 0
                 End If
                 For a = 0 To NLoci - 1
-                    GenotypesOffspring(offs, a, 1) = GENEPOP.RandomlySelectedAllele(indexFemale, a)
+                    GenotypesOffspring(offs, a, 1) = GENEPOP.RandomlySelectedAllele(pop, a)
                 Next 'a
 
             End If
