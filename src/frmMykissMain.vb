@@ -799,7 +799,7 @@ Public Class frmMykissMain
         Dim MaxLOI As Integer = mData.MaxL_OffspringIDs
         Dim MaxLI As Integer = mData.MaxL_AdultIDs
 
-        Dim RSed(,) As Double = Nothing
+        Dim TPed(,) As Double = Nothing
 
         'Do an exhaustive search and find the number of mismatches
         Dim s As New System.Text.StringBuilder
@@ -831,8 +831,8 @@ Public Class frmMykissMain
         Dim MostLikelyMales(,) As Integer = Nothing
         Dim MostLikelyNMisMatches(,) As Integer = Nothing
 
-        ' RSed(O, T) is the P(T) value printed beside each candidate pair below.
-        mData.FindParentPairsWithFewestMismatches(MostLikelyFemales, MostLikelyMales, MostLikelyNMisMatches, RSed)
+        ' TPed(O, T) is the P(T) value printed beside each candidate pair below.
+        mData.FindParentPairsWithFewestMismatches(MostLikelyFemales, MostLikelyMales, MostLikelyNMisMatches, TPed)
 
         With s
             .Append("MYKISS Mismatch Identification of PARENT PAIRS" & vbCrLf)
@@ -873,10 +873,9 @@ Public Class frmMykissMain
                     .Append(vbTab)
                     .Append(mData.MaleIDs(MostLikelyMales(O, T)).PadRight(MaxLI))
                     .Append(vbTab)
-                    .Append(CStr(BestMM))
+                    .Append(BestMM)
                     .Append(vbTab)
-                    Dim d As Double = RSed(O, T)
-                    .Append(Format(d, "0.00000000000000"))
+                    .Append(Format(TPed(O, T), "0.00000000000000"))
                     .Append(vbTab)
                     .Append(vbTab)
                 Next
@@ -921,11 +920,11 @@ Public Class frmMykissMain
                 Dim Offspring1 As Integer = mData.GenotypesOffspring(O, L, 0)
                 Dim Offspring2 As Integer = mData.GenotypesOffspring(O, L, 1)
 
-                Dim Mint1 As Integer = mData.GenotypesFemales(F, L, 0)
-                Dim Mint2 As Integer = mData.GenotypesFemales(F, L, 1)
+                Dim Mom1 As Integer = mData.GenotypesFemales(F, L, 0)
+                Dim Mom2 As Integer = mData.GenotypesFemales(F, L, 1)
 
-                Dim Mext1 As Integer = mData.GenotypesMales(M, L, 0)
-                Dim Mext2 As Integer = mData.GenotypesMales(M, L, 1)
+                Dim Dad1 As Integer = mData.GenotypesMales(M, L, 0)
+                Dim Dad2 As Integer = mData.GenotypesMales(M, L, 1)
 
                 Dim ID1 As String
                 Dim ID2 As String
@@ -935,7 +934,7 @@ Public Class frmMykissMain
 
                 ' A locus is bracketed when the offspring's genotype cannot come from this mother
                 ' and father together at that locus.
-                Dim Possible As Boolean = RelatednessCalculations.ParentageTripletPossible(Mint1, Mint2, Offspring1, Offspring2, Mext1, Mext2)
+                Dim Possible As Boolean = RelatednessCalculations.ParentageTripletPossible(Mom1, Mom2, Offspring1, Offspring2, Dad1, Dad2)
 
                 Dim blnMismatch As Boolean
                 If Possible = True Then blnMismatch = False Else blnMismatch = True
@@ -957,12 +956,12 @@ Public Class frmMykissMain
             ' The unsampled mother slot gets an ID only, with no genotype.
             If F < mData.NAdultFemalesSampled Then
                 For L As Integer = 0 To mData.NLoci - 1
-                    Dim Mint1 As Integer = mData.GenotypesFemales(F, L, 0)
-                    Dim Mint2 As Integer = mData.GenotypesFemales(F, L, 1)
+                    Dim Mom1 As Integer = mData.GenotypesFemales(F, L, 0)
+                    Dim Mom2 As Integer = mData.GenotypesFemales(F, L, 1)
                     Dim ID1 As String
                     Dim ID2 As String
-                    If Mint1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mint1)
-                    If Mint2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mint2)
+                    If Mom1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mom1)
+                    If Mom2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mom2)
                     ID1 = ID1.PadLeft(NAlleleChars_Longest + 1)
                     ID2 = ID2.PadRight(NAlleleChars_Longest + 1)
                     sG.Append(ID1 & "," & ID2)
@@ -978,12 +977,12 @@ Public Class frmMykissMain
             ' The unsampled father slot gets an ID only, with no genotype.
             If M < mData.NAdultMalesSampled Then
                 For L As Integer = 0 To mData.NLoci - 1
-                    Dim Mext1 As Integer = mData.GenotypesMales(M, L, 0)
-                    Dim Mext2 As Integer = mData.GenotypesMales(M, L, 1)
+                    Dim Dad1 As Integer = mData.GenotypesMales(M, L, 0)
+                    Dim Dad2 As Integer = mData.GenotypesMales(M, L, 1)
                     Dim ID1 As String
                     Dim ID2 As String
-                    If Mext1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mext1)
-                    If Mext2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mext2)
+                    If Dad1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Dad1)
+                    If Dad2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Dad2)
                     ID1 = ID1.PadLeft(NAlleleChars_Longest + 1)
                     ID2 = ID2.PadRight(NAlleleChars_Longest + 1)
                     sG.Append(ID1 & "," & ID2)
@@ -1038,17 +1037,13 @@ Public Class frmMykissMain
 
         'Mothers: indices of the females and their numbers of mismatches
         Dim MostLikelyFemales(,) As Integer = Nothing
-        Dim MostLikelyMales(,) As Integer = Nothing
-        ' Below, the second array is read as the mismatch count for the female in the same cell,
-        ' not as male indices.
-        mData.FindMothersWithFewestMismatches(MostLikelyFemales, MostLikelyMales)
+        Dim MotherMismatches(,) As Integer = Nothing
+        mData.FindMothersWithFewestMismatches(MostLikelyFemales, MotherMismatches)
 
         'Fathers: indices of the males and their numbers of mismatches
-        Dim MostLikelyFemales2(,) As Integer = Nothing
-        Dim MostLikelyMales2(,) As Integer = Nothing
-        ' The argument order is the reverse of the mother call. Here MostLikelyMales2 holds the
-        ' male indices and MostLikelyFemales2 holds the mismatch counts read below.
-        mData.FindFathersWithFewestMismatches(MostLikelyMales2, MostLikelyFemales2)
+        Dim FatherMismatches(,) As Integer = Nothing
+        Dim MostLikelyMales(,) As Integer = Nothing
+        mData.FindFathersWithFewestMismatches(MostLikelyMales, FatherMismatches)
 
         Dim NAlleleChars_Longest As Integer = mData.MaxL_AlleleIDs
         Dim MaxLI As Integer = mData.MaxL_AdultIDs
@@ -1084,7 +1079,7 @@ Public Class frmMykissMain
             s.Append(mData.OffspringIDs(O).PadRight(MaxLOI))
             s.Append(vbTab)
             For F As Integer = 0 To mData.NAdultFemalesSampled - 1
-                Dim MisM As Integer = MostLikelyMales(O, F)
+                Dim MisM As Integer = MotherMismatches(O, F)
                 ' Ends the row at the first female over the limit, which relies on counts rising
                 ' across the row.
                 If MisM > Mismatches Then Exit For
@@ -1106,9 +1101,9 @@ Public Class frmMykissMain
             s.Append(mData.OffspringIDs(O).PadRight(MaxLOI))
             s.Append(vbTab)
             For M As Integer = 0 To mData.NAdultMalesSampled - 1
-                Dim MisM As Integer = MostLikelyFemales2(O, M)
+                Dim MisM As Integer = FatherMismatches(O, M)
                 If MisM > Mismatches Then Exit For
-                Dim MisF As Integer = MostLikelyMales2(O, M)
+                Dim MisF As Integer = MostLikelyMales(O, M)
                 Dim Fs As String = mData.MaleIDs(MisF).PadRight(MaxLI)
                 s.Append(Fs & vbTab & MisM & vbTab)
             Next
@@ -1188,7 +1183,7 @@ Public Class frmMykissMain
             For a As Integer = 0 To mData.NAdultFemalesSampled - 1
                 F = MostLikelyFemales(O, a)
                 strFemaleID = mData.FemaleIDs(F).PadRight(MaxLI)
-                MM = MostLikelyMales(O, a)
+                MM = MotherMismatches(O, a)
                 ' Ends this offspring's block with a blank line at the first mother over the
                 ' limit.
                 If MM > Mismatches Then sG.AppendLine() : Exit For
@@ -1206,14 +1201,14 @@ Public Class frmMykissMain
                     For L As Integer = 0 To mData.NLoci - 1
                         Dim Offspring1 As Integer = mData.GenotypesOffspring(O, L, 0)
                         Dim Offspring2 As Integer = mData.GenotypesOffspring(O, L, 1)
-                        Dim Mint1 As Integer = mData.GenotypesFemales(F, L, 0)
-                        Dim Mint2 As Integer = mData.GenotypesFemales(F, L, 1)
+                        Dim Mom1 As Integer = mData.GenotypesFemales(F, L, 0)
+                        Dim Mom2 As Integer = mData.GenotypesFemales(F, L, 1)
                         Dim ID1 As String
                         Dim ID2 As String
-                        If Mint1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mint1)
-                        If Mint2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mint2)
+                        If Mom1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mom1)
+                        If Mom2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mom2)
 
-                        Dim Possible As Boolean = RelatednessCalculations.ParentagePairPossible(Mint1, Mint2, Offspring1, Offspring2)
+                        Dim Possible As Boolean = RelatednessCalculations.ParentagePairPossible(Mom1, Mom2, Offspring1, Offspring2)
 
                         If Possible = False Then
                             ID1 = "<" & ID1
@@ -1284,9 +1279,9 @@ Public Class frmMykissMain
             sG.AppendLine()
 
             For a As Integer = 0 To mData.NAdultMalesSampled - 1
-                M = MostLikelyMales2(O, a)
+                M = MostLikelyMales(O, a)
                 strMaleID = mData.MaleIDs(M).PadRight(MaxLI)
-                MM = MostLikelyFemales2(O, a)
+                MM = FatherMismatches(O, a)
                 ' Ends this offspring's block with a blank line at the first father over the
                 ' limit.
                 If MM > Mismatches Then sG.AppendLine() : Exit For
@@ -1305,17 +1300,17 @@ Public Class frmMykissMain
                         Dim Offspring1 As Integer = mData.GenotypesOffspring(O, L, 0)
                         Dim Offspring2 As Integer = mData.GenotypesOffspring(O, L, 1)
 
-                        Dim Mext1 As Integer = mData.GenotypesMales(M, L, 0)
-                        Dim Mext2 As Integer = mData.GenotypesMales(M, L, 1)
+                        Dim Dad1 As Integer = mData.GenotypesMales(M, L, 0)
+                        Dim Dad2 As Integer = mData.GenotypesMales(M, L, 1)
 
 
                         Dim ID1 As String
                         Dim ID2 As String
 
-                        If Mext1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Mext1)
-                        If Mext2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Mext2)
+                        If Dad1 = -1 Then ID1 = "?" Else ID1 = mData.AlleleIDs(L, Dad1)
+                        If Dad2 = -1 Then ID2 = "?" Else ID2 = mData.AlleleIDs(L, Dad2)
 
-                        Dim blnPossible As Boolean = RelatednessCalculations.ParentagePairPossible(Mext1, Mext2, Offspring1, Offspring2)
+                        Dim blnPossible As Boolean = RelatednessCalculations.ParentagePairPossible(Dad1, Dad2, Offspring1, Offspring2)
 
                         If blnPossible = False Then
                             ID1 = "<" & ID1
