@@ -214,7 +214,7 @@ Public Class CSimulatedGenotypesUniform
             For j = 0 To mNAlleles(i) - 1
                 ' Two copies per individual. Example: 10 copies among 20 individuals gives 10/40 =
                 ' 0.25.
-                mAlleleFrequencies(i, j) = CDbl(mAlleleCounts(i, j)) / CDbl(2 * mNInds)
+                mAlleleFrequencies(i, j) = mAlleleCounts(i, j) / (2 * mNInds)
             Next
         Next
         Return True

@@ -36,7 +36,7 @@ Module Temp
 
         ' ---- INITIALIZE ---- '
         Dim i As Integer
-        Dim AlleleIsUnique As Boolean
+        Dim AlleleIsListed As Boolean
 
         ' Get names of possible alleles in dam's alleles.  These are the observed alleles plus the alleles "already present" which is taken to be allele k.  We represent alleles as number between 0 and the total number of alleles at the locus, k, minus one.
         Dim DamAlleles(3) As Integer
@@ -62,25 +62,24 @@ Module Temp
             DamAlleleFreqs(n_dam_alleles - 1) = FDamObs2
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_dam_alleles - 1
-            ' The flag is set when the offspring allele is already listed. For a duplicate, the
-            ' dam-side frequency is kept and FOffObs1 is not used.
-            If OffObs1 = DamAlleles(i) Then AlleleIsUnique = True : Exit For
+            ' For a listed allele, the dam-side frequency is kept and FOffObs1 is not used.
+            If OffObs1 = DamAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_dam_alleles += 1
             DamAlleles(n_dam_alleles - 1) = OffObs1
             DamAlleleFreqs(n_dam_alleles - 1) = FOffObs1
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_dam_alleles - 1
-            If OffObs2 = DamAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs2 = DamAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_dam_alleles += 1
             DamAlleles(n_dam_alleles - 1) = OffObs2
             DamAlleleFreqs(n_dam_alleles - 1) = FOffObs2
@@ -115,24 +114,24 @@ Module Temp
             SireAlleleFreqs(n_sire_alleles - 1) = FSireObs2
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
 
         For i = 0 To n_sire_alleles - 1
-            If OffObs1 = SireAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs1 = SireAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_sire_alleles += 1
             SireAlleles(n_sire_alleles - 1) = OffObs1
             SireAlleleFreqs(n_sire_alleles - 1) = FOffObs1
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_sire_alleles - 1
-            If OffObs2 = SireAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs2 = SireAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_sire_alleles += 1
             SireAlleles(n_sire_alleles - 1) = OffObs2
             SireAlleleFreqs(n_sire_alleles - 1) = FOffObs2
@@ -281,7 +280,7 @@ Module Temp
         Debug.Assert(e2 >= 0 And e2 <= 1)
 
         Dim i As Integer
-        Dim AlleleIsUnique As Boolean
+        Dim AlleleIsListed As Boolean
 
         ' The possible alleles in the "unknown parent" are the other alleles.  Other
         ' alleles are modeled as an "already present" allele whose name is k.
@@ -302,23 +301,23 @@ Module Temp
             ParentAlleleFreqs(1) = FParentObs2
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_parent_alleles - 1
-            If OffObs1 = ParentAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs1 = ParentAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_parent_alleles += 1
             ParentAlleles(n_parent_alleles - 1) = OffObs1
             ParentAlleleFreqs(n_parent_alleles - 1) = FOffObs1
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_parent_alleles - 1
-            If OffObs2 = ParentAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs2 = ParentAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_parent_alleles += 1
             ParentAlleles(n_parent_alleles - 1) = OffObs2
             ParentAlleleFreqs(n_parent_alleles - 1) = FOffObs2
@@ -410,7 +409,7 @@ Module Temp
         Debug.Assert(e2 >= 0 And e2 <= 1)
 
         Dim i As Integer
-        Dim AlleleIsUnique As Boolean
+        Dim AlleleIsListed As Boolean
 
         ' The possible alleles in the "unknown parent" are the other alleles.  Other
         ' alleles are modeled as an "already present" allele whose name is k.
@@ -430,23 +429,23 @@ Module Temp
             ParentAlleleFreqs(1) = FParentObs2
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_parent_alleles - 1
-            If OffObs1 = ParentAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs1 = ParentAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_parent_alleles += 1
             ParentAlleles(n_parent_alleles - 1) = OffObs1
             ParentAlleleFreqs(n_parent_alleles - 1) = FOffObs1
         End If
 
-        AlleleIsUnique = False
+        AlleleIsListed = False
         For i = 0 To n_parent_alleles - 1
-            If OffObs2 = ParentAlleles(i) Then AlleleIsUnique = True : Exit For
+            If OffObs2 = ParentAlleles(i) Then AlleleIsListed = True : Exit For
         Next i
 
-        If Not AlleleIsUnique Then
+        If Not AlleleIsListed Then
             n_parent_alleles += 1
             ParentAlleles(n_parent_alleles - 1) = OffObs2
             ParentAlleleFreqs(n_parent_alleles - 1) = FOffObs2
