@@ -491,7 +491,7 @@ Public Class CParentsOffspring
         Dim j As Integer
         Dim k As Integer
         Dim theta As Double
-        Dim CidsP As Double
+        Dim PofO As Double
 
         'gives Parameters(0) a starting point for the array offsets
         Dim offset As Integer
@@ -565,8 +565,8 @@ Public Class CParentsOffspring
         Dim logPofO As Double
         Dim Pjk As Double
         Dim PoC_ijk As Double
-        Dim trPFI As Double
-        Dim trPMI As Double
+        Dim pAk As Double
+        Dim pAl As Double
         Dim Mg1 As Integer
         Dim Mg2 As Integer
         Dim Fg1 As Integer
@@ -575,10 +575,10 @@ Public Class CParentsOffspring
         'second part of the sum
         'go through every combination of parentage triplets
         For k = 0 To NOffspring - 1
-            ' CidsP is this offspring's likelihood, summed over the sampled dams weighted by
+            ' PofO is this offspring's likelihood, summed over the sampled dams weighted by
             ' their shares. After the dam loop, the unsampled-dam term weighted by pii_i is
             ' added.
-            CidsP = 0
+            PofO = 0
             'loop through every possible parental combination that consists of one unknown parent
             For i = 0 To NAdultFemalesSampled - 1
 
@@ -601,16 +601,16 @@ Public Class CParentsOffspring
 
                     ' The unknown sire's side uses the smoothed population frequencies of the
                     ' offspring's two alleles.
-                    trPFI = mAlleleFrequenciesRM(locus, offA)
-                    trPMI = mAlleleFrequenciesRM(locus, offB)
+                    pAk = mAlleleFrequenciesRM(locus, offA)
+                    pAl = mAlleleFrequenciesRM(locus, offB)
 
-                    Pjk = Pjk * RelatednessCalculations.TransmissionProbability_OneParentUnknown(Fg1, Fg2, offA, offB, trPFI, trPMI)
+                    Pjk = Pjk * RelatednessCalculations.TransmissionProbability_OneParentUnknown(Fg1, Fg2, offA, offB, pAk, pAl)
 
                     If Pjk = 0 Then Exit For
 
                 Next locus   'loops for locus
 
-                CidsP = CidsP + PoC_ijk * Pjk
+                PofO = PofO + PoC_ijk * Pjk
 
             Next
             '=================================
@@ -628,13 +628,13 @@ Public Class CParentsOffspring
             Dim suma As Double
             suma = pii_i * pjka
 
-            CidsP = CidsP + suma
+            PofO = PofO + suma
 
             ' The mixture is a probability, so it is expected in (0, 1]. A value of 0 here
             ' would make the log below -Infinity.
-            System.Diagnostics.Debug.Assert(CidsP > 0 And CidsP <= 1)
+            System.Diagnostics.Debug.Assert(PofO > 0 And PofO <= 1)
 
-            logPofO = logPofO + Math.Log(CidsP)
+            logPofO = logPofO + Math.Log(PofO)
         Next
 
         ' Negated so that the simplex, which minimizes, maximizes the likelihood.
@@ -991,14 +991,10 @@ Public Class CParentsOffspring
             End If
         Loop
 
-        'sets FCarat to the minimum
-        Dim FCarat As Double
         ' Returns whichever interior point scored lower.
         If (fax < fbx) Then
-            FCarat = fax
             Return x1
         Else
-            FCarat = fbx
             Return x2
         End If
 
@@ -2825,8 +2821,8 @@ Public Class CParentsOffspring
 next_locus:
                             Next i
 
-                            '5-10-06 changed. the reactive success was found to be too low
-                            'RS is lower when reactive success is split across unsampled alleles.
+                            '5-10-06 changed. the reproductive success was found to be too low
+                            'RS is lower when reproductive success is split across unsampled alleles.
                             If LocusIndex < NLoci Then
                                 ' Rescales a product over LocusIndex scored loci to NLoci
                                 ' loci, so triplets with missing data stay comparable with
