@@ -2090,6 +2090,14 @@ Public Class CParentsOffspring
             .Simulated = True
         End With
 
+        ' As in an opened file, every pair may mate until a MATING file says otherwise.
+        ReDim MatingArray(0 To mmNFemalesSampled, 0 To mmNMalesSampled)
+        For Dam = 0 To mmNFemalesSampled
+            For Sire = 0 To mmNMalesSampled
+                MatingArray(Dam, Sire) = True
+            Next
+        Next
+
     End Sub
     ''' <summary>
     ''' Converts a stock and a within-stock position into one index, in stock order. Example: 10

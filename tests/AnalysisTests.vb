@@ -23,9 +23,14 @@ Public Class AnalysisTests
         Assert.Equal(6, mData.NAdultMalesSampled)
         Assert.Equal(40, mData.NOffspring)
         Assert.Equal(3, mData.NLoci)
+        ' The pair search runs on simulated data as on an opened file.
+        Dim Females(,) As Integer = Nothing, Males(,) As Integer = Nothing
+        Dim MM(,) As Integer = Nothing, PT(,) As Double = Nothing
+        mData.FindParentPairsWithFewestMismatches(Females, Males, MM, PT)
         For O As Integer = 0 To 39
             Dim Dam As Integer = mData.OffspringDams(O)
             Dim Sire As Integer = mData.OffspringSires(O)
+            If Dam < 5 And Sire < 6 Then Assert.Equal(0, MM(O, 0))
             For L As Integer = 0 To 2
                 Dim o1 As Integer = mData.GenotypesOffspring(O, L, 0)
                 Dim o2 As Integer = mData.GenotypesOffspring(O, L, 1)
